@@ -1,0 +1,4 @@
+namespace SellaLia
+{
+    public delegate void DownloadValvesDelegate(DownloadValvesClass @object);
+}

@@ -1,0 +1,8 @@
+namespace SellaLia
+{
+    public enum Item_action_enum : byte {
+        Start,
+        Run,
+        Rerun
+    };
+}

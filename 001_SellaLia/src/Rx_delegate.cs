@@ -1,0 +1,4 @@
+namespace SellaLia
+{
+    public delegate void Rx_delegate(ISI_Finished SI, ISV_Message Rx_Message);
+}

@@ -1,0 +1,9 @@
+using System;
+
+namespace SellaLia {
+    public partial class SByte_Datum : SByteDatumBase {
+        public override Object Clone() {
+            return CopyAsSByteDatum();
+        }
+    }
+}

@@ -1,0 +1,4 @@
+namespace SellaLia
+{
+    public delegate void Tx_Event_Delegate(ISV_Message Message);
+}

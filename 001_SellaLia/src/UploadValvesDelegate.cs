@@ -1,0 +1,4 @@
+namespace SellaLia
+{
+    public delegate void UploadValvesDelegate(UploadValvesClass @object);
+}
