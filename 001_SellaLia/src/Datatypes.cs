@@ -118,7 +118,7 @@ namespace SellaLia
                     return System_Status_e.normal;
                 case Height_Preset_e.high:
                     return System_Status_e.high;
-                case Height_Preset_e.manual:
+                case Height_Preset_e.manual_ht:
                     return System_Status_e.manual_ht;
                 case Height_Preset_e.hold:
                     return System_Status_e.Hold;

@@ -1,6 +1,3 @@
-using ProductionDL;
-using ds30Gui;
-using AsyncTinyBus;
 
 namespace SellaLia
 {

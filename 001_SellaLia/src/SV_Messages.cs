@@ -1,9 +1,4 @@
 using System;
-using DepthSpace;
-using ds3BIOS;
-using ds3BIOS_EC;
-using ds600;
-using ds4405;
 using ds30Loader;
 using System.Runtime.InteropServices;
 using SellaLia;

@@ -1,8 +1,3 @@
-using DepthSpace;
-using ds3BIOS;
-using ds3BIOS_EC;
-using ds600;
-using ds4405;
 using ds30Loader;
 using System;
 using System.Text;
