@@ -18,10 +18,10 @@ namespace SellaLia
             [param: MarshalAs(UnmanagedType.U1)]
             set 
             {
-                if (((The_Next_Value != (byte)0x00) != value) || (NextValid == (bool)false))
+                if (((The_Last_Value != (byte)0x00) != value) || (LastValid == (bool)false))
                 {
-                    The_Next_Value = ((value == true) ? ((byte)(0x01)) : ((byte)(0x00)));
-                    this.NextValid = (bool)true;
+                    The_Last_Value = ((value == true) ? ((byte)(0x01)) : ((byte)(0x00)));
+                    this.LastValid = (bool)true;
                     this.raise_Next_Changed(this);
                 }
             }
@@ -102,6 +102,28 @@ namespace SellaLia
 
             Message.ToPacket<byte>(return_value, message_offset);  
         }
+
+        public override void FromBytes(byte[] ByteArray, UInt16 Offset)
+        {
+            Next_Value = (bool)(ByteArray[Offset] != (byte)0x00);
+        }
+
+        public override void ToBytes(byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value:
+                    {
+                        ByteArray[Offset] = ((The_Last_Value == (byte)0x00) ? ((byte)0x00) : ((byte)0x01));
+                        break;
+                    }
+                case Datum_Value_Enum.Next_Value:
+                    {
+                        ByteArray[Offset] = ((The_Next_Value == (byte)0x00) ? ((byte)0x00) : ((byte)0x01));
+                        break;
+                    }
+            }
+        }
         public override void generate_ErrorMessage_Generic()
         {
             StringBuilder ErrMsg = new StringBuilder();
@@ -169,6 +191,17 @@ namespace SellaLia
                 ConvertedInput = (byte)((tempValue == false) ? 0x00 : 0x01);
             }
             return (return_value);
+        }
+
+        [return: MarshalAs(UnmanagedType.U1)]
+        public virtual bool ConvertStringTo(string InputString, ref bool ConvertedInput, ref string Warning)
+        {
+            if (bool.TryParse(InputString, out ConvertedInput))
+            {
+                return (bool)true;
+            }
+            Warning = string.Format("\"{0}\" is not a boolean.  {1}", InputString, Error_Message_Generic);
+            return (bool)false;
         }
 
         public override unsafe void Commit_postpone(bool* changed)

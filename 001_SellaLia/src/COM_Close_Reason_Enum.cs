@@ -5,6 +5,8 @@ namespace SellaLia
         Terminated, 
         Set_Parameters, 
         Read_Error, 
-        Write_Error
+        Write_Error,
+        Open,
+        AccessDenied
     };
 }

@@ -31,6 +31,21 @@ namespace SellaLia {
 		public event Rx_OnTime_Delegate PC_RX_OnTime_Event = null;
 		public event Device_Found_Delegate Device_Found_Changed = null;
 
+		// read timeout while no answer is awaited, and write timeout, in ms
+		protected const int Idle_Read_Timeout = 10, Write_Timeout = 100;
+
+		public unsafe COM_Resource() {
+			Our_Turn = new ManualResetEvent(true);
+			theDevice_Found = new bool[14];
+			packet_builder = new Packet_Builder_Class();
+			PC_Rx_OnTime_Stat = (RX_Stat_Class*)Module1.@new((uint)sizeof(RX_Stat_Class));
+			default_timeouts = (_COMMTIMEOUTS*)Module1.@new((uint)sizeof(_COMMTIMEOUTS));
+			TX_Msg_Track = new TX_Tracking_Struct();
+			TXSI_Network_Mode = new TX_Sched_Item_NM_Relinquish_Class();
+			Default_Device_Found_Handler = Default_Device_Found_Handler_CB;
+			Device_Found_Handler = Default_Device_Found_Handler;
+		}
+
 		protected void raise_Tx_Event(ISV_Message value0) {
 			Tx_Event_Delegate temp = Tx_Event;
 			if (temp != null)
@@ -129,9 +144,9 @@ namespace SellaLia {
 			{
 				TXSI_Network_Mode.enabled = value;
 				if (value)
-					ISV_Message.Set_All_NM_Timeouts();
+					SV_Message.Set_All_NM_Timeouts();
 				else
-					ISV_Message.Set_All_Default_Timeouts();
+					SV_Message.Set_All_Default_Timeouts();
 			}
 		}
 		public unsafe double good_byte_percent { get { return *packet_builder.PC_Acc_Bytes_Stat; } }
@@ -149,9 +164,82 @@ namespace SellaLia {
 				hCOMPort = (void *)0u;
 			}
 			_ds30Loader_.Common.delete(packet_builder.noise_obj);
+			packet_builder.noise_obj = null;
 			return true;
 		}
 		public unsafe bool ComPort_Opened() { return ((void *)0 != hCOMPort); }
+		// Opens the port raw at 38400 8N1; on failure errormsg and Last_COM_Error tell why.
+		public unsafe bool OpenComPort(string port, ref string errormsg) {
+			CloseComPort();
+			Last_COM_Port_Used = port;
+			Last_COM_Error = null;
+			COM_Close_Reason = COM_Close_Reason_Enum.None;
+			packet_builder.noise_obj = (Rx_Noise_Class*)Module1.@new((uint)sizeof(Rx_Noise_Class));
+			packet_builder.ClearState();
+			hCOMPort = _ds30Loader_.Common.CreateFile(port);
+			if ((void *)0 == hCOMPort)
+				Last_COM_Error = "Error opening COM port " + port + "\nExtended Message: " + Get_Last_COM_Error();
+			else if (!SetTimeouts(Idle_Read_Timeout, Write_Timeout) || !DiscardBuffers())
+				CloseComPort();
+			if (!ComPort_Opened())
+				errormsg = Last_COM_Error;
+			return ComPort_Opened();
+		}
+		// The receive path, one read per call of the RX scheduler: waits at most the time the awaited
+		// answer has left (else the idle read timeout) for the bytes the packet builder asks for,
+		// then reports noise and routes a finished frame.
+		public unsafe void Receive() {
+			int timeout = tracking_packet() ? get_read_timeout(TX_Msg_Track.timeouts) : Idle_Read_Timeout;
+			uint count = 0;
+			if (!SetTimeouts(timeout, Write_Timeout))
+				return;
+			if (0 == _ds30Loader_.Common.ReadFile(hCOMPort, packet_builder.getBuffer(), packet_builder.getBytes_requested(), &count)) {
+				Last_COM_Error = "Error reading COM port " + Last_COM_Port_Used + "\nExtended Message: " + Get_Last_COM_Error();
+				COM_Close_Reason = COM_Close_Reason_Enum.Read_Error;
+				Set_Break_Reason(Break_Reason_Enum.Shutdown);
+				return;
+			}
+			BuildPacket_Enum result = packet_builder.BuildPacket((byte)count);
+			Rx_Noise_Class* noise = packet_builder.noise_obj;
+			if (noise->count > 0) {
+				Send_Bad_COM_bytes((byte*)noise, (byte)noise->count);
+				noise->count = 0;
+			}
+			if (result == BuildPacket_Enum.Building)
+				return;
+			SV_Packet_Class* packet = packet_builder.New_Packet();
+			ISV_Message message = SV_Message.allocate_SV_Message(SV_Message.Get_PM_Type(packet), packet);
+			message.setAsReceived((byte*)packet_builder.get_CRC_buffer());
+			packet_builder.ClearState();
+			if (result == BuildPacket_Enum.Done)
+				Message_Router(message);
+			else
+				Raise_Rx_Decode_Error_Event((SV_Unconverted_Message)message);
+		}
+		// Sends a scheduled item's message as from us and tracks its answer; false when the write fails.
+		public unsafe bool Transmit(ISV_Message message) {
+			message.Sender_ID = ID_types_e.Diagnostic_Computer;
+			message.Tracking = TX_Msg_Track;
+			message.setAsTransmitted();
+			byte* frame = (byte*)message.Packet->data;
+			uint count = 0;
+			if (0 == _ds30Loader_.Common.WriteFile(hCOMPort, frame, frame[1] + 2u, &count)) {
+				Last_COM_Error = "Error writing COM port " + Last_COM_Port_Used + "\nExtended Message: " + Get_Last_COM_Error();
+				COM_Close_Reason = COM_Close_Reason_Enum.Write_Error;
+				Set_Break_Reason(Break_Reason_Enum.Shutdown);
+				return false;
+			}
+			raise_Tx_Event(message);
+			recent_tx = true;
+			Is_Our_Turn = false;
+			return TX_Msg_Track.Add_Tracking(message);
+		}
+		// The accepted bytes and on-time answers, for the statistics events the RX scheduler raises now and then.
+		public unsafe void Raise_Statistics_Events() {
+			PC_Rx_OnTime_update();
+			raise_PC_Accepted_Bytes_Event(good_byte_percent);
+			raise_PC_RX_OnTime_Event(PC_Rx_OnTime_Stat->Device_Percentages());
+		}
 		public void Raise_Rx_Event(ISV_Message Rx_Message, bool Addressed_To_Us) {
 			if (Scheduled_Item != null) {
 				if (Scheduled_Item.Action == Item_action_enum.Run || Scheduled_Item.Action == Item_action_enum.Rerun) {
@@ -253,7 +341,7 @@ namespace SellaLia {
 		}
 		public string Get_Last_COM_Error() {
 			int error_code = System.Runtime.InteropServices.Marshal.GetLastWin32Error();
-			string str = new System.ComponentModel.Win32Exception(error_code).Message;
+			string str = _ds30Loader_.Common.FormatMessage(error_code);
 			return str;
 		}
 		public void Clear_Devices_Found()

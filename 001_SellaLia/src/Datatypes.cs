@@ -103,6 +103,29 @@ namespace SellaLia
 
 
 
+        public static string Height_Preset_ToString(Height_Preset_e height_status)
+        {
+            switch (height_status)
+            {
+                case Height_Preset_e.full_exhaust:
+                    return "Full Exhaust";
+                case Height_Preset_e.on_bumpers:
+                    return "On Bumpers";
+                case Height_Preset_e.low:
+                    return "Lowered";
+                case Height_Preset_e.normal:
+                    return "Standard";
+                case Height_Preset_e.high:
+                    return "Raised";
+                case Height_Preset_e.manual_ht:
+                    return "Manual Height";
+                case Height_Preset_e.hold:
+                    return "Hold";
+                default:
+                    return "Undefined";
+            }
+        }
+
         public static System_Status_e toSystem_Status(Height_Preset_e height_status)
         {
 

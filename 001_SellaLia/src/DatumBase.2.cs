@@ -14,7 +14,7 @@ namespace SellaLia
     #region Enums
 
     //for Datum event handler delegates
-    public enum Operation_Enum : byte { Committed, Reverted, Changed, None }
+    public enum Operation_Enum : byte { Committed, Reverted, Changed, None, Receive = Committed }
 
     #endregion Enums
 
@@ -104,6 +104,8 @@ namespace SellaLia
         public virtual void Revert_finalize(bool changed) { if (changed) { raise_Operation(this, Operation_Enum.Reverted); } }
         public abstract unsafe void Commit_postpone(bool* changed);
         public abstract unsafe void Revert_postpone(bool* changed);
+        public virtual unsafe void Commit() { bool changed = false; Commit_postpone(&changed); Commit_finalize(changed); }
+        public virtual unsafe void Revert() { bool changed = false; Revert_postpone(&changed); Revert_finalize(changed); }
 
         public abstract object Clone();
         public virtual bool IsEqual(Datum_Convert_Interface Other) { return false; }
@@ -130,7 +132,7 @@ namespace SellaLia
         public virtual void FromBytes(Byte[] ByteArray) { FromBytes(ByteArray, 0); }
         public abstract void FromBytes(Byte[] ByteArray, UInt16 Offset);
         public virtual void ToBytes(Byte[] ByteArray, Datum_Value_Enum which) { ToBytes(ByteArray, 0, which); }
-        public virtual void ToBytes(Byte[] ByteArray) { ToBytes(ByteArray, 0); }
+        public virtual void ToBytes(Byte[] ByteArray) { ToBytes(ByteArray, (UInt16)0); }
         public virtual void ToBytes(Byte[] ByteArray, UInt16 Offset) { ToBytes(ByteArray, Offset, Datum_Value_Enum.Last_Value); }
         public abstract void ToBytes(Byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which);
 
@@ -330,6 +332,21 @@ namespace SellaLia
             }
         }
 
+        public override void FromBytes(Byte[] ByteArray, UInt16 Offset)
+        {
+            Next_Value = ByteArray[Offset];
+        }
+
+        public override void ToBytes(Byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value: ByteArray[Offset] = this.The_Last_Value; break;
+                case Datum_Value_Enum.Next_Value: ByteArray[Offset] = this.The_Next_Value; break;
+                default: break;
+            }
+        }
+
         public override void generate_ErrorMessage_Generic()
         {
             System.Text.StringBuilder sb = new System.Text.StringBuilder();
@@ -342,6 +359,13 @@ namespace SellaLia
             byte ConvertedInput = 0;
             if (ConvertStringTo(InputString, ref ConvertedInput, ref Last_Error_Message_Value) == true) { this.Next_Value = ConvertedInput; return true; }
             else { return false; }
+        }
+
+        public override bool ConvertStringTo(string InputString, ref byte ConvertedInput, ref string Warning)
+        {
+            if (byte.TryParse(InputString, out ConvertedInput)) { return true; }
+            Warning = string.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
+            return false;
         }
 
         public override string ToString(Datum_Value_Enum which)
@@ -480,6 +504,13 @@ namespace SellaLia
     #region Datum Types
     public partial class UByte_Datum : ByteDatumBase
     {
+        #region constructors
+        public UByte_Datum(string Name1) : base(Name1, false) { }
+        public UByte_Datum(string Name1, byte min, byte max) : base(Name1, min, max, false) { }
+        public UByte_Datum(string Name1, System.ValueType Address1, byte min, byte max, bool Read_Only1) : base(Name1, Address1, min, max, Read_Only1) { }
+        public UByte_Datum(string Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1) : base(Name1, Address1, min, max, Read_Only1) { }
+        #endregion constructors
+
         #region methods
         public override object Clone() { return CloneAsUByteDatum(); }
         #endregion methods

@@ -226,6 +226,20 @@ namespace SellaLia
             raise_Operation(this, Operation_Enum.Reverted);
         }
 
+        public virtual unsafe void Commit()
+        {
+            bool changed = false;
+            this.Commit_postpone(&changed);
+            this.Commit_finalize(changed);
+        }
+
+        public virtual unsafe void Revert()
+        {
+            bool changed = false;
+            this.Revert_postpone(&changed);
+            this.Revert_finalize(changed);
+        }
+
         public virtual bool IsEqual(Datum_Convert_Interface Other)
         {
             return false;
@@ -382,6 +396,12 @@ namespace SellaLia
                 Module1.yy =  (ushort)((uint)(ushort)Address1 + (uint)(ushort)dataSize);
             }
             this.Last_Error_Message_Value = "";
+            this.Initialize_Max_Min();
+        }
+
+        // Works the limits out; the fractional types call it again once their fractional_digits is set.
+        protected void Initialize_Max_Min()
+        {
             this.Max_Min_Initialize();
             if (!this.max_min_in_range_of())
                 throw new ApplicationException();

@@ -286,6 +286,30 @@ namespace SellaLia
                 raise_Operation(this, Operation_Enum.Reverted);
         }
 
+        public unsafe void Commit_postpone(Boolean* changed)
+        {
+            Commit_postpone(ref *changed);
+        }
+
+        public unsafe void Revert_postpone(Boolean* changed)
+        {
+            Revert_postpone(ref *changed);
+        }
+
+        public virtual void Commit()
+        {
+            Boolean changed = false;
+            Commit_postpone(ref changed);
+            Commit_finalize(changed);
+        }
+
+        public virtual void Revert()
+        {
+            Boolean changed = false;
+            Revert_postpone(ref changed);
+            Revert_finalize(changed);
+        }
+
         public abstract Object Clone();
 
         public virtual Boolean IsEqual(Datum_Convert_Interface Other)
@@ -345,7 +369,7 @@ namespace SellaLia
 
         public virtual void ToBytes(Byte[] ByteArray)
         {
-            ToBytes(ByteArray, 0);
+            ToBytes(ByteArray, (UInt16)0);
         }
 
         public virtual void ToBytes(Byte[] ByteArray, UInt16 Offset)

@@ -318,6 +318,20 @@ namespace SellaLia
                 raise_Operation(this, Operation_Enum.Reverted);
             }
         }
+
+        public virtual unsafe void Commit()
+        {
+            bool changed = false;
+            Commit_postpone(&changed);
+            Commit_finalize(changed);
+        }
+
+        public virtual unsafe void Revert()
+        {
+            bool changed = false;
+            Revert_postpone(&changed);
+            Revert_finalize(changed);
+        }
         
 
         #endregion Member_Methods

@@ -272,6 +272,22 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
+    public virtual unsafe void Commit()
+    {
+      Boolean changed = false;
+      Commit_postpone(&changed);
+      Commit_finalize(changed);
+    }
+
+    //---------------------------------------------------------
+    public virtual unsafe void Revert()
+    {
+      Boolean changed = false;
+      Revert_postpone(&changed);
+      Revert_finalize(changed);
+    }
+
+    //---------------------------------------------------------
     public virtual Boolean IsEqual(Datum_Convert_Interface Other)
     {
       return false;
@@ -353,7 +369,7 @@ namespace SellaLia
     //---------------------------------------------------------
     public virtual void ToBytes(Byte[] ByteArray)
     {
-      ToBytes(ByteArray, 0);
+      ToBytes(ByteArray, (ushort)0);
     }
 
     //---------------------------------------------------------

@@ -128,6 +128,14 @@ namespace SellaLia
                 return false;
         }
 
+        public override bool ConvertStringTo(string InputString, ref double ConvertedInput, ref string Warning)
+        {
+            if (double.TryParse(InputString, out ConvertedInput))
+                return true;
+            Warning = String.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
+            return false;
+        }
+
         public override string ToString(Datum_Value_Enum which)
         {
             switch (which)

@@ -107,7 +107,7 @@ namespace SellaLia
       }
 
       // get the CSV file format
-      if (valveCSV.fileType == SavedValvesEnum.undefined)
+      if (valveCSV.fileType == SavedValvesEnum.Undefined)
       {
         return false;
       }
@@ -160,6 +160,51 @@ namespace SellaLia
       }
 
       return true;
+    }
+
+    // first bytes of every dump file (layout in DumpFiles.cs)
+    public const string DumpFile_Header = "QuaveVik Dump";
+
+    public static Boolean readDumpFile_Header(System.IO.FileStream fh, ref string Errortext)
+    {
+      byte[] header = new byte[DumpFile_Header.Length];
+
+      if ((fh.Read(header, 0, header.Length) != header.Length) || (Encoding.ASCII.GetString(header) != DumpFile_Header))
+      {
+        Errortext = String.Format("File \"{0}\" is not a dump file", fh.Name);
+        return false;
+      }
+      return true;
+    }
+
+    // Puts back Last -> Next of the datums marked in writableArr (all of them if it is null);
+    // finalize raises their Reverted event, changed is set if any value went back.
+    public static unsafe void revert_NVM(NVM_List NVM, Boolean[] writableArr, Boolean finalize, ref Boolean changed)
+    {
+      for (int i = 0; i < NVM.NVM_Datum_Array.Length; i++)
+      {
+        if ((writableArr == null) || writableArr[i])
+        {
+          bool datum_changed = false;
+          NVM.NVM_Datum_Array[i].Revert_postpone(&datum_changed);
+          if (finalize)
+          {
+            NVM.NVM_Datum_Array[i].Revert_finalize(datum_changed);
+          }
+          changed |= datum_changed;
+        }
+      }
+    }
+
+    public static void revert_NVM(NVM_List[] multiNVM_Data, Boolean[][] multiWritableArr, Boolean finalize, ref Boolean changed)
+    {
+      for (int i = 0; i < multiNVM_Data.Length; i++)
+      {
+        if (multiNVM_Data[i] != null)
+        {
+          revert_NVM(multiNVM_Data[i], (multiWritableArr == null) ? null : multiWritableArr[i], finalize, ref changed);
+        }
+      }
     }
 
     public static NVM_List[] AllocMultiNVMArr()

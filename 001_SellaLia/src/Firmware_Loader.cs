@@ -294,6 +294,32 @@ namespace SellaLia
 			}
 		}
 
+		// Shows the loader's progress: the operation started, the bar, a failure's message; the
+		// end of a good load turns the button to Ok.
+		protected void ds30LoaderEventHandler(object obj, clsds30EventArgs e)
+		{
+			string optext = null;
+			if (!this.OperationText(e.operation, ref optext))
+			{
+				return;
+			}
+			if (e.eventType == clsds30EventArgs.EventType.Failed)
+			{
+				this.lblStatus.Text = optext + ": " + e.message;
+				return;
+			}
+			if (e.eventType == clsds30EventArgs.EventType.Started)
+			{
+				this.lblStatus.Text = optext;
+			}
+			this.pbLoad.Value = e.value;
+			if (e.eventType == clsds30EventArgs.EventType.Success && e.operation == clsds30EventArgs.OperationType.WriteData)
+			{
+				this.lblStatus.Text = "Firmware loaded";
+				this.set_btnProgress(Button_State_Enum.Ok);
+			}
+		}
+
 		protected bool OperationText([In] Enum operation, ref string optext)
 		{
 			switch ((clsds30EventArgs.OperationType)operation)
@@ -435,7 +461,6 @@ namespace SellaLia
 				this.lblStatus.Size = new Size(152, 17);
 				this.lblStatus.TabIndex = 17;
 				this.lblStatus.Text = "                  ";
-				this.btnProgress.DialogResult = System.Windows.Forms.DialogResult.Cancel;
 				this.btnProgress.Enabled = false;
 				this.btnProgress.Location = new Point(245, 277);
 				this.btnProgress.Margin = new Padding(3, 2, 3, 2);

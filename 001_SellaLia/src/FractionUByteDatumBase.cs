@@ -20,6 +20,33 @@ namespace SellaLia
             base.Max_Min_Initialize();
         }
 
+        // The base constructor works the limits out before fractional_digits is set: they are worked out again.
+        public FractionUByteDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, bool Read_Only1)
+            : base(Name1, Address1, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        public FractionUByteDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, double min, double max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        public FractionUByteDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        public virtual string ToString(double value)
+        {
+            return (value.ToString("F" + (byte)fractional_digits));
+        }
+
         public override string ToString(Datum_Value_Enum which)
         {
             switch (which)
@@ -49,7 +76,7 @@ namespace SellaLia
             double min_allowed;
             double max_allowed;
 
-            if (max_min_init_status == Max_Min_Init_Enum.Defaults)
+            if (max_min_init_status == Max_Min_Init_Enum.None)
             {
                 return ((bool)true);
             }
@@ -178,6 +205,28 @@ namespace SellaLia
                     }
                 default:
                     {
+                        break;
+                    }
+            }
+        }
+
+        public override void FromBytes(byte[] ByteArray, ushort Offset)
+        {
+            Next_Value = toDouble(ByteArray[Offset]);
+        }
+
+        public override void ToBytes(byte[] ByteArray, ushort Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value:
+                    {
+                        ByteArray[Offset] = fromDouble(Last_Value);
+                        break;
+                    }
+                case Datum_Value_Enum.Next_Value:
+                    {
+                        ByteArray[Offset] = fromDouble(Next_Value);
                         break;
                     }
             }

@@ -4,7 +4,8 @@ namespace SellaLia
         _10ths        = 1,
         _100ths       = 2,
         _1000ths      = 3,
-        _10000ths     = 4
+        _10000ths     = 4,
+        one_decimal   = _10ths
     };
 
 

@@ -28,6 +28,35 @@ namespace SellaLia
         }
 
         //-------------------------------------------------------------------------
+        // The base constructor works the limits out before fractional_digits is set: they are worked out again.
+        public FractionalDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, bool Read_Only1)
+            : base(Name1, Address1, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        public FractionalDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, double min, double max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        public FractionalDatumBase(string Name1, ValueType Address1, Fraction_Format_Enum digits, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+            fractional_digits = digits;
+            Initialize_Max_Min();
+        }
+
+        //-------------------------------------------------------------------------
+        public virtual string ToString(double value)
+        {
+            return value.ToString("F" + (byte)fractional_digits);
+        }
+
+        //-------------------------------------------------------------------------
         public override string ToString(Datum_Value_Enum which)
         {
             switch (which)
@@ -184,6 +213,27 @@ namespace SellaLia
 
                 case Datum_Value_Enum.Next_Value:
                     Message.ToPacket<UInt32>(fromDouble(Next_Value), message_offset);
+                    break;
+            }
+        }
+
+        //-------------------------------------------------------------------------
+        public override void FromBytes(byte[] ByteArray, UInt16 Offset)
+        {
+            Next_Value = toDouble(BitConverter.ToUInt32(ByteArray, Offset));
+        }
+
+        //-------------------------------------------------------------------------
+        public override void ToBytes(byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value:
+                    BitConverter.GetBytes(fromDouble(Last_Value)).CopyTo(ByteArray, Offset);
+                    break;
+
+                case Datum_Value_Enum.Next_Value:
+                    BitConverter.GetBytes(fromDouble(Next_Value)).CopyTo(ByteArray, Offset);
                     break;
             }
         }

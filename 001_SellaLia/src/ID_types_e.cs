@@ -16,6 +16,7 @@ namespace SellaLia
         Sensor_3            = 0x0C,
         Sensor_4            = 0x0D,
         Diagnostic_Computer = 0x0E,
+        QuaveVik_main_board_revC = 0x0F,   // the firmware loader's target until a device is set
         Undefined           = 0xFF
     }
 }

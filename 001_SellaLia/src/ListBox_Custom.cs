@@ -1,12 +1,23 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.Threading;
 using System.Windows.Forms;
 
 namespace SellaLia{
     public class ListBox_Custom : ListBox
     {
-        public short lbxLogData_Size = 1;
+        // The number of rows; setting it adds the rows that are missing.
+        public short lbxLogData_Size
+        {
+            get { return LogData_Size; }
+            set
+            {
+                LogData_Size = value;
+                while (Items.Count < value) { LogDataList.Add(""); LogDataBCList.Add(white_brush); Items.Add(""); }
+            }
+        }
+        private short LogData_Size;
 
         // The text of each row.
         public List<string> LogDataList = new List<string>();
@@ -20,10 +31,11 @@ namespace SellaLia{
 
                 // Initialize Lock
                 Print_Lock_Object = new object();
-                Print_Lock = new msclr.@lock(Print_Lock_Object, msclr.lock_when.lock_later);
 
                 // Background Color support
                 BC_brushes_dict = new Dictionary<Color, Brush>();
+                // One row until the owner sets the size
+                lbxLogData_Size = 1;
                 // Configure base control behavior
                 SetStyle(ControlStyles.OptimizedDoubleBuffer, true);
                 SetStyle(ControlStyles.UserPaint, true);
@@ -57,7 +69,6 @@ namespace SellaLia{
         private short FirstRowi = 0, LastRowi = 0;
 
         protected object Print_Lock_Object;
-        protected msclr.@lock Print_Lock;
 
         protected Dictionary<Color, Brush> BC_brushes_dict;
 
@@ -122,7 +133,7 @@ namespace SellaLia{
         public void Print_Packet( String next_line, Color BC ){
             Brush b = null;
 
-            Print_Lock.acquire(); // prevent competing threads from printing concurrently because log order would not be deterministic.
+            Monitor.Enter(Print_Lock_Object); // prevent competing threads from printing concurrently because log order would not be deterministic.
 
                 // First search BCs to see if we have a brush already mapped to a Color.
                 b = null;
@@ -151,7 +162,7 @@ namespace SellaLia{
                 r.Height = r.Height + r.Height;
 
             Invalidate(r); // Calls OnPaint() eventually
-            Print_Lock.release();
+            Monitor.Exit(Print_Lock_Object);
 
         } // END Print_Packet()
 

@@ -56,7 +56,7 @@ namespace SellaLia
       byte valveid;
 
       // if this was the last Tx_Scheduler Item for this call to "start", then run the callback
-      if ((reason == Finished_Reason_Enum.No_Error) && ((Tx_Scheduler_Item as TX_Sched_Item_Download_to_Datum_Array_Class).Extended_Request_Error == Last_TX_Errors_Enum.No_Error))
+      if ((reason == Finished_Reason_Enum.Completed) && ((Tx_Scheduler_Item as TX_Sched_Item_Download_to_Datum_Array_Class).Extended_Request_Error == Datumx_Error_Enum.None))
       {
         valveid = (byte)((Tx_Scheduler_Item as TX_Sched_Item_Download_to_Datum_Array_Class).Device_ID);
 

@@ -135,6 +135,12 @@ namespace SellaLia {
             return copies;
         }
 
+        /// <summary> Finishes the commits postponed while the packets came in: raises Operation for each datum si..ei that changed. </summary>
+        public static void Commit_finalize(Datum_Convert_Interface[] Datum_Array, bool[] changed, ushort Datum_Array_si, ushort Datum_Array_ei) {
+            for (ushort i = Datum_Array_si; i <= Datum_Array_ei; i++)
+                Datum_Array[i].Commit_finalize(changed[i]);
+        }
+
         /// <summary> Used to create a message with data to write out in a SV_Request_Data_Write_Message message; </summary>
         public void Data_Array_To_Packet(ushort Datum_Array_si, ushort Datum_Array_ei, ref SV_Request_Data_Write_Message Message) { Data_Array_To_Packet(this.NVM_Datum_Array,Datum_Array_si,Datum_Array_ei,ref Message); }
 
@@ -149,5 +155,46 @@ namespace SellaLia {
         }
 
 
+    }
+}
+
+namespace SellaLia {
+    // The packet statics: a datum array read from and written to data messages, at most 32 data bytes each.
+    public abstract partial class NVM_List {
+        /// <summary> Fills an NVM write request with the datums si..ei (contiguous addresses). </summary>
+        public static void Data_Array_To_Packet(Datum_Convert_Interface[] Datum_Array, ushort Datum_Array_si, ushort Datum_Array_ei, ref SV_Request_Data_Write_Message Message, Datum_Value_Enum which) {
+            SV_Data_Message data_message = Message;
+            byte offset = 0;
+            for (ushort i = Datum_Array_si; i <= Datum_Array_ei; i++) {
+                Datum_Array[i].ToPacket(ref data_message, offset, which);
+                offset += Datum_Array[i].Data_Size;
+            }
+            Message.Data_Type = Data_Type_Enum.NVM;
+            Message.Address = Datum_Array[Datum_Array_si].Address;
+            Message.Data_Count = offset;
+        }
+
+        /// <summary> Reads the data response into the datums from DestArray_i on (Next_Value), committing them; changed gets which changed. </summary>
+        public static unsafe void Packet_To_Data_Array(ISV_Message Message, ushort Message_i, Datum_Convert_Interface[] Datum_Array, ushort DestArray_i, bool[] changed) {
+            SV_Data_Message data_message = (SV_Data_Message)Message;
+            for (ushort i = DestArray_i, offset = Message_i; i < Datum_Array.Length && offset < data_message.Data_Count; offset += Datum_Array[i].Data_Size, i++) {
+                Datum_Array[i].FromPacket(ref data_message, (byte)offset);
+                fixed (bool* changed_i = &changed[i])
+                    Datum_Array[i].Commit_postpone(changed_i);
+            }
+        }
+
+        /// <summary> After a write: true when the data response holds the datums' next values, which are then committed. </summary>
+        public static unsafe bool Packet_Verify_Commit(ISV_Message Message, ushort Message_i, Datum_Convert_Interface[] Datum_Array, ushort DestArray_i, bool[] changed) {
+            SV_Data_Message data_message = (SV_Data_Message)Message;
+            ushort i, offset;
+            for (i = DestArray_i, offset = Message_i; i < Datum_Array.Length && offset < data_message.Data_Count; offset += Datum_Array[i].Data_Size, i++)
+                if (!Datum_Array[i].MatchesPacket(ref data_message, (byte)offset))
+                    return false;
+            for (i = DestArray_i, offset = Message_i; i < Datum_Array.Length && offset < data_message.Data_Count; offset += Datum_Array[i].Data_Size, i++)
+                fixed (bool* changed_i = &changed[i])
+                    Datum_Array[i].Commit_postpone(changed_i);
+            return true;
+        }
     }
 }

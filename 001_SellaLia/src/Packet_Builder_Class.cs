@@ -16,6 +16,57 @@ namespace SellaLia
         protected unsafe Calculate_CRC_Class* CRC_obj;
         protected Type new_packet_type;
 
+        public unsafe Packet_Builder_Class()
+        {
+            noise_obj = (Rx_Noise_Class*)Module1.@new((uint)sizeof(Rx_Noise_Class));
+            PC_Acc_Bytes_Stat = (RX_Stat_Class*)Module1.@new((uint)sizeof(RX_Stat_Class));
+            buffer = (Packet_Data_Struct*)Module1.@new(49u);
+            CRC_obj = (Calculate_CRC_Class*)Module1.@new((uint)sizeof(Calculate_CRC_Class));
+            noCRC = false;
+            new_packet_type = null;
+            setState(Receiver_State_Enum.TXBLOCK_CHR);
+        }
+
+        /// <summary>Checks the bytes the current state asked for and moves on.
+        /// Returns -1 to reject them, else a BuildPacket_Enum value.</summary>
+        protected unsafe sbyte CheckPacket()
+        {
+            byte* frame = (byte*)buffer;
+            switch (receiverState)
+            {
+                case Receiver_State_Enum.TXBLOCK_CHR:
+                    if (frame[0] != (byte)245)
+                        return (sbyte)-1;
+                    setState(Receiver_State_Enum.Length);
+                    return (sbyte)BuildPacket_Enum.Building;
+                case Receiver_State_Enum.Length:
+                    if (frame[1] < (byte)5 || frame[1] > (byte)47)
+                        return (sbyte)-1;
+                    setState(Receiver_State_Enum.Remaining_Packet);
+                    return (sbyte)BuildPacket_Enum.Building;
+                case Receiver_State_Enum.Remaining_Packet:
+                    received_CRC = *(ushort*)(frame + frame[1]);
+                    if (!noCRC && received_CRC != CRC_obj->Calculate(frame, frame[1]))
+                        return (sbyte)-1;
+                    SV_Packet_Class packet = new SV_Packet_Class();
+                    packet.data = buffer;
+                    new_packet_type = SV_Message.Get_PM_Type(&packet);
+                    if (!Module1.amy(PC_Acc_Bytes_Stat, (byte)(frame[1] + 2), (byte)0))
+                        throw new ApplicationException("RX_Stat_Class: failed updating performance counters.");
+                    setState(Receiver_State_Enum.Done);
+                    return (sbyte)(new_packet_type == null ? BuildPacket_Enum.Unknown_Pkt_Type : BuildPacket_Enum.Done);
+            }
+            return (sbyte)BuildPacket_Enum.Done;
+        }
+
+        /// <summary>After BuildPacket returned Done or Unknown_Pkt_Type: a new packet holding a copy of the frame.</summary>
+        public unsafe SV_Packet_Class* New_Packet()
+        {
+            SV_Packet_Class* packet = Module1.anc((SV_Packet_Class*)Module1.@new(28u), (Packet_Data_Struct*)Module1.@new(49u));
+            *packet->data = *buffer;
+            return packet;
+        }
+
         public bool getIgnore_CRC()
         {
             return noCRC;
@@ -120,11 +171,11 @@ namespace SellaLia
             SV_Packet_Class* sVPacketClassPtr = Module1.anq(Line);
             if (sVPacketClassPtr != null)
             {
-                Type pmType = ISV_Message.Get_PM_Type(sVPacketClassPtr);
+                Type pmType = SV_Message.Get_PM_Type(sVPacketClassPtr);
                 if (pmType == (Type)null)
                     return (ISV_Message)null;
                 else
-                    return ISV_Message.allocate_SV_Message(pmType, sVPacketClassPtr);
+                    return SV_Message.allocate_SV_Message(pmType, sVPacketClassPtr);
             }
             else
                 return (ISV_Message)null;
@@ -187,7 +238,7 @@ namespace SellaLia
                     else
                         ireject((byte)received);
                 }
-                if ((int)available_byte_count == 0 || (int)byte_count_req > (int)available_byte_count)
+                if ((int)available_byte_count == 0 || (int)byte_count_req > (int)available_byte_count || receiverState == Receiver_State_Enum.Done)
                     break;
             }
             return (BuildPacket_Enum)result;

@@ -136,6 +136,12 @@ namespace SellaLia
         protected bool[] availMultiDevice;
         protected byte[] map_device_ID_to_section;
 
+        public ReadCSV(string _filepath) : base(_filepath)
+        {
+            //a multi-valve header column is "ID x", x being the valve ID
+            multivalve_header_regex = new System.Text.RegularExpressions.Regex("^\\s*ID\\s*(\\d{1,2})\\s*$", System.Text.RegularExpressions.RegexOptions.IgnoreCase);
+        }
+
 		[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
 		protected bool check_multivalve_header(string[] columns, ref String Errortext)
         {
@@ -414,6 +420,7 @@ namespace SellaLia
             this.reader.Close();
             Warningtext = theLP.sbWarning.ToString();
             Errortext = theLP.sbError.ToString();
+            writableArr = theLP.WrittenArr;
             if (theLP.parseOk)
                 return true;
 
@@ -511,6 +518,10 @@ namespace SellaLia
     public partial class WriteSinglePlainCSV : CSV_Class, IWriteSingle, IDisposable
     {
         protected System.IO.StreamWriter writer;
+
+        public WriteSinglePlainCSV(string _filepath) : base(_filepath)
+        {
+        }
 
         protected virtual void write_header_section()
         {
@@ -703,6 +714,16 @@ namespace SellaLia
         protected byte[] NVM_Data_array_i;
         protected uint subarray_length;
         protected string theComments;
+
+        public WriteMultiPlainCSV(string _filepath, bool[] map_device_available) : base(_filepath)
+        {
+            //the IDs of the available devices, in the order of their columns
+            List<byte> availDevice = new List<byte>();
+            for (byte i = 0; i < map_device_available.GetLength(0); i++)
+                if (map_device_available[i])
+                    availDevice.Add(i);
+            this.NVM_Data_array_i = availDevice.ToArray();
+        }
 
         protected virtual void write_header_section (byte device_id)
         {
@@ -1092,7 +1113,7 @@ namespace SellaLia
             try
             {
 
-                if (!DumpRoutines.readDumpFile_Header(fh, Errortext))
+                if (!DumpRoutines.readDumpFile_Header(fh, ref Errortext))
                 {
                     fh.Close();
                     return null;

@@ -121,6 +121,27 @@ namespace SellaLia
             }
         }
 
+        //---------------------------------------------------------
+        public override void FromBytes(Byte[] ByteArray, ushort Offset)
+        {
+            Next_Value = (sbyte)ByteArray[Offset];
+        }
+
+        //---------------------------------------------------------
+        public override void ToBytes(Byte[] ByteArray, ushort Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value:
+                    ByteArray[Offset] = (byte)The_Last_Value;
+                    break;
+
+                case Datum_Value_Enum.Next_Value:
+                    ByteArray[Offset] = (byte)The_Next_Value;
+                    break;
+            }
+        }
+
 
         //---------------------------------------------------------
         public override void generate_ErrorMessage_Generic()
@@ -140,6 +161,16 @@ namespace SellaLia
                 Next_Value = ConvertedInput;
                 return true;
             }
+            return false;
+        }
+
+        //---------------------------------------------------------
+        [return: MarshalAs(UnmanagedType.U1)]
+        public override Boolean ConvertStringTo(String InputString, ref sbyte ConvertedInput, ref String Warning)
+        {
+            if (sbyte.TryParse(InputString, out ConvertedInput))
+                return true;
+            Warning = String.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
             return false;
         }
 

@@ -2,6 +2,16 @@ namespace SellaLia
 {
     public partial class SDWord_F_Datum : FractionalDatumBase
     {
+        public SDWord_F_Datum(string Name1, System.ValueType Address1, Fraction_Format_Enum digits, double min, double max, bool Read_Only1)
+            : base(Name1, Address1, digits, min, max, Read_Only1)
+        {
+        }
+
+        public SDWord_F_Datum(string Name1, System.ValueType Address1, Fraction_Format_Enum digits, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+            : base(Name1, Address1, digits, min, max, Read_Only1)
+        {
+        }
+
         public override object Clone()
         {
             return this.CopyAsSDWordDatum();

@@ -62,6 +62,36 @@ namespace SellaLia
             : base(_ThePacket, null)
         {
         }
+
+        // The payload (layout in Native_Packet.cs); the status wrappers are kept and refreshed on each read.
+        unsafe public SV_Process_Packet_Message_Struct* Process_Data
+        { get { return (SV_Process_Packet_Message_Struct*)(*(byte**)this.Packet + 5); } }
+
+        System_Status_Class the_Current_Mode = new System_Status_Class(0);
+        Fault_Codes_Class the_Fault_Codes = new Fault_Codes_Class(0);
+        Control_Flags_Class the_Control_Flags = new Control_Flags_Class(0);
+        Current_Status_Class the_Current_Status = new Current_Status_Class(0);
+
+        unsafe public System_Status_Class Current_Mode { get { the_Current_Mode.Value = Process_Data->System_Status; return the_Current_Mode; } }
+        unsafe public Fault_Codes_Class Fault_Codes { get { the_Fault_Codes.Value = Process_Data->Fault_Codes; return the_Fault_Codes; } }
+        unsafe public Control_Flags_Class Control_Flags { get { the_Control_Flags.Value = Process_Data->Control_Flags; return the_Control_Flags; } }
+        unsafe public Current_Status_Class Current_Status { get { the_Current_Status.Value = Process_Data->Current_Status; return the_Current_Status; } }
+        unsafe public Speed_State_Class Speed_State { get { return new Speed_State_Class((speed_state_e)Process_Data->Speed_State); } }
+        unsafe public Height_Preset_e Next_Height { get { return (Height_Preset_e)Process_Data->Next_Height; } }
+        unsafe public float Lever_Angle { get { return Process_Data->Lever_Angle / 10f; } }
+        unsafe public Voltage_Class Valve_Voltage { get { return new Voltage_Class(Process_Data->Valve_Voltage, 16, 65.536); } }
+
+        protected override void Dispose(bool A_0)
+        {
+            if (A_0)
+            {
+                the_Current_Mode.Dispose();
+                the_Fault_Codes.Dispose();
+                the_Control_Flags.Dispose();
+                the_Current_Status.Dispose();
+            }
+            base.Dispose(A_0);
+        }
     }
     public class SV_Vehicle_Data_Message : SV_Message, ISV_Message
     {
@@ -90,7 +120,7 @@ namespace SellaLia
         }
         unsafe override public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
         {
-            SV_Process_Packet_Message_Struct* ptr = (SV_Process_Packet_Message_Struct*)((SV_Process_Packet_Message_Struct*)(*(int*)this.Packet + 5));
+            SV_Process_Packet_Message_Struct* ptr = (SV_Process_Packet_Message_Struct*)((SV_Process_Packet_Message_Struct*)(*(byte**)this.Packet + 5));
             string[] array = new string[2];
             array[0] = Convert.ToString(*(ushort*)ptr);
             array[1] = Convert.ToString(*((byte*)ptr + 2));
@@ -107,9 +137,12 @@ namespace SellaLia
             thePacket = Packet;
         }
 
+        unsafe public System_Status_e mode
+        { get { return (System_Status_e)(*(byte**)this.thePacket)[8]; } set { (*(byte**)this.thePacket)[8] = (byte)value; } }
+
         unsafe public string[] ToCSV()
         {
-            SV_Command_Mode_Struct* CMD_ptr = (SV_Command_Mode_Struct*)((SV_Command_Mode_Struct*)(*(int*)this.thePacket + 8));
+            SV_Command_Mode_Struct* CMD_ptr = (SV_Command_Mode_Struct*)((SV_Command_Mode_Struct*)(*(byte**)this.thePacket + 8));
             var arg = new string[1];   
             arg[0] = Convert.ToString((int)((byte*)CMD_ptr)[0]);
 
@@ -128,7 +161,7 @@ namespace SellaLia
 
         unsafe public string[] ToCSV()
         {
-            SV_Command_Com_Silence_Struct* CS_ptr = (SV_Command_Com_Silence_Struct*)((SV_Command_Com_Silence_Struct*)(*(int*)this.thePacket+8));
+            SV_Command_Com_Silence_Struct* CS_ptr = (SV_Command_Com_Silence_Struct*)((SV_Command_Com_Silence_Struct*)(*(byte**)this.thePacket+8));
             var arg = new string[1];
             arg[0] = Convert.ToString(*(ushort*)CS_ptr);
 
@@ -145,6 +178,9 @@ namespace SellaLia
         {
             thePacket = Packet;
         }
+
+        unsafe public Move_Type_Enum move_type
+        { get { return (Move_Type_Enum)(*(byte**)this.thePacket)[8]; } set { (*(byte**)this.thePacket)[8] = (byte)value; } }
     }
 
     public partial class SV_Command_Message : SV_Message, ISV_Message
@@ -200,17 +236,40 @@ namespace SellaLia
                     this.Dispose(true);
             }
         }
+        public SV_Command_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, cmnd_type_e _Command)
+            : base(_Dest, _Protocol_Option, null)
+        {
+            unsafe { ((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5))->Command_Type = (byte)_Command; }
+            set_command_type();
+        }
+
+        // The views of the command's arguments over the packet.
+        unsafe public void set_command_type()
+        {
+            command_mode = new SV_Command_Mode(this.thePacket);
+            command_move = new SV_Command_Move(this.thePacket);
+            com_silence = new SV_Command_Com_Silence(this.thePacket);
+        }
+
+        // The devices that carry out the command: bit n for ID n.
+        unsafe public void Set_Targets(ID_types_e[] Targets)
+        {
+            ushort mask = 0;
+            foreach (ID_types_e target in Targets)
+                mask |= (ushort)(1 << (byte)target);
+            ((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5))->Targets = mask;
+        }
+
         unsafe override public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
         {
-            SV_Command_Message_Struct* cmdptr = (SV_Command_Message_Struct*)((SV_Command_Message_Struct*)(*(int*)this.Packet + 5));
+            SV_Command_Message_Struct* cmdptr = (SV_Command_Message_Struct*)((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5));
             
+            string[] cmndarg = null;
             // Get the data fields
             if (*((byte*)cmdptr + 2) == 0)
             {
-                command_mode.ToCSV();
+                cmndarg = command_mode.ToCSV();
             }
-
-            string[] cmndarg = null;
 
             var arg = new string[3];
             arg[0] = "";
@@ -293,6 +352,10 @@ namespace SellaLia
         {
 
         }
+        public SV_Keep_Alive_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option, null)
+        {
+        }
         
     }
     public class SV_NM_Relinquish_Message : SV_Keep_Alive_Message, ISV_Message
@@ -336,6 +399,16 @@ namespace SellaLia
         {
 
         }
+        public SV_Empty_Protocol_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option)
+        {
+        }
+
+        // the status poll: the answer is the valve's process packet
+        public override bool Default_Response_Filter(ISV_Message Message_Packet)
+        {
+            return base.Default_Response_Filter(Message_Packet) && Message_Packet is SV_Process_Packet_Message;
+        }
     }
 
     public class SV_Ping_Message : SV_Keep_Alive_Message, ISV_Message
@@ -359,6 +432,10 @@ namespace SellaLia
             : base(_ThePacket)
         {
         }
+        public SV_Ping_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option)
+        {
+        }
     }
 
     public abstract class SV_Data_Message : SV_Message
@@ -374,6 +451,32 @@ namespace SellaLia
             : base(_ThePacket, Resp_Filter)
         {
         }
+        public SV_Data_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, Response_Filter_Delegate Resp_Filter)
+            : base(_Dest, _Protocol_Option, Resp_Filter)
+        {
+        }
+
+        // The data descriptor (layout in Native_Packet.cs)
+        unsafe public Data_Type_Enum Data_Type { get { return (Data_Type_Enum)Frame[5]; } set { Frame[5] = (byte)value; } }
+        unsafe public Spec_Data_ID_e Spec_Data_ID { get { return (Spec_Data_ID_e)Frame[6]; } set { Frame[6] = (byte)value; } }
+        unsafe public byte Data_Count { get { return Frame[7]; } set { Frame[7] = value; } }
+        unsafe public uint Address { get { return *(uint*)(Frame + 9); } set { *(uint*)(Frame + 9) = value; } }
+
+        // A value in the data bytes, message_offset bytes after their start.
+        unsafe public T FromPacket<T>(byte message_offset) where T : unmanaged
+        {
+            return *(T*)(Frame + 13 + message_offset);
+        }
+        unsafe public void ToPacket<T>(T value, byte message_offset) where T : unmanaged
+        {
+            *(T*)(Frame + 13 + message_offset) = value;
+        }
+
+        // a data request is answered by a data response
+        public override bool Default_Response_Filter(ISV_Message Message_Packet)
+        {
+            return base.Default_Response_Filter(Message_Packet) && Message_Packet is SV_Data_Response_Message;
+        }
         //---------------------------
 
         unsafe virtual public byte[] ArrFromPacket(byte message_offset, byte message_length)
@@ -381,7 +484,7 @@ namespace SellaLia
 
             byte[] our_values = new byte[message_length];
 
-            System.Runtime.InteropServices.Marshal.Copy((IntPtr)(*(int*)this.Packet + message_offset + 13), our_values, 0, message_length);
+            System.Runtime.InteropServices.Marshal.Copy((IntPtr)(*(byte**)this.Packet + message_offset + 13), our_values, 0, message_length);
 
             return our_values;
         }
@@ -412,6 +515,14 @@ namespace SellaLia
         {
 
         }
+        unsafe public SV_Request_Data_Read_Message(SV_Packet_Class* _ThePacket)
+            : base(_ThePacket, null)
+        {
+        }
+        public SV_Request_Data_Read_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option, null)
+        {
+        }
 
 
 
@@ -439,6 +550,14 @@ namespace SellaLia
             : base((SV_Data_Message)Template)
         {
 
+        }
+        unsafe public SV_Request_Data_Write_Message(SV_Packet_Class* _ThePacket)
+            : base(_ThePacket, null)
+        {
+        }
+        public SV_Request_Data_Write_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option, null)
+        {
         }
 
 
@@ -469,6 +588,10 @@ namespace SellaLia
 
         unsafe public SV_Data_Response_Message(SV_Packet_Class* _ThePacket)
             : base(_ThePacket, null)
+        {
+        }
+        public SV_Data_Response_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option)
+            : base(_Dest, _Protocol_Option, null)
         {
         }
 
@@ -523,6 +646,9 @@ namespace SellaLia
             : base(_Dest, _Protocol_Option)
         {
         }
+
+        public ushort Angle_Center { get { return FromPacket<ushort>(0); } }
+        public bool Center_Found { get { return FromPacket<byte>(2) != 0; } }
     }
 
     public class SV_Control_Motor_Test_Message : SV_Message, ISV_Message

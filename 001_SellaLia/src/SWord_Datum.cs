@@ -8,6 +8,21 @@ namespace SellaLia
     /// </summary>
     public partial class SWord_Datum : WordDatumBase2
     {
+        public SWord_Datum(string Name1)
+            : base(Name1, false)
+        {
+        }
+
+        public SWord_Datum(string Name1, ValueType Address1, short min, short max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+        }
+
+        public SWord_Datum(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+            : base(Name1, Address1, min, max, Read_Only1)
+        {
+        }
+
         /// <summary>
         /// <inheritdoc cref="DatumBase4.Clone()"/>
         /// </summary>

@@ -82,6 +82,11 @@ namespace SellaLia
                 }
             }
         }
+        public unsafe Test_Suite_Info_Class(UInt16 _The_Value)
+        {
+            info = (info_u*)Module1.@new(2);
+            *((UInt16*)info) = _The_Value;
+        }
         unsafe private void delete_info()
         {
             Module1.delete(info);
@@ -126,6 +131,10 @@ namespace SellaLia
             {
                 Module1.set_timeout_ms(uTimeouts, value);
             }
+        }
+        public unsafe Timeouts_Class(UInt16 _timeout_ms)
+        {
+            uTimeouts = Module1.aqg((Timeouts_uClass*)Module1.@new(32u), _timeout_ms);
         }
         unsafe private void delete_uTimeouts()
         {
@@ -203,9 +212,9 @@ namespace SellaLia
                     the_valid = false;
             }
         }
-        public Susp_Mode_Class(Susp_Mode_Enum _The_Value)
+        public Susp_Mode_Class(susp_mode_e _The_Value)
         {
-            this.Susp_Mode = (susp_mode_e)_The_Value;
+            this.Value = _The_Value;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator ==(Susp_Mode_Class A, Susp_Mode_Class B)
@@ -223,6 +232,14 @@ namespace SellaLia
         public override string ToString()
         {
             return ToString(ConvEnumStrEnum.Discription);
+        }
+        public virtual string ToString(ConvEnumStrEnum options)
+        {
+            string o = ((options & ConvEnumStrEnum.Long) == ConvEnumStrEnum.Long) ? Convert.ToString((byte)Susp_Mode) : null;
+
+            if ((options & ConvEnumStrEnum.Discription) == ConvEnumStrEnum.Discription)
+                return (the_valid ? Susp_Mode.ToString() : "invalid") + (o != null ? " (" + o + ")" : "");
+            return o;
         }
     }
     public partial class Tag_Mode_Class
@@ -253,9 +270,9 @@ namespace SellaLia
                     this.the_valid = false;
             }
         }
-        public Tag_Mode_Class(Tag_Mode_Enum _The_Value)
+        public Tag_Mode_Class(tag_mode_e _The_Value)
         {
-            this.Tag_Mode = (tag_mode_e)_The_Value;
+            this.Value = _The_Value;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator ==(Tag_Mode_Class A, Tag_Mode_Class B)
@@ -273,6 +290,14 @@ namespace SellaLia
         public override string ToString()
         {
             return ToString(ConvEnumStrEnum.Discription);
+        }
+        public virtual string ToString(ConvEnumStrEnum options)
+        {
+            string o = ((options & ConvEnumStrEnum.Long) == ConvEnumStrEnum.Long) ? Convert.ToString((byte)Tag_Mode) : null;
+
+            if ((options & ConvEnumStrEnum.Discription) == ConvEnumStrEnum.Discription)
+                return (the_valid ? Tag_Mode.ToString() : "invalid") + (o != null ? " (" + o + ")" : "");
+            return o;
         }
     }
     public class Motor_Fault_Reg_Class : IDisposable
@@ -648,6 +673,8 @@ namespace SellaLia
             {
                 if (base2Str != null)
                     sb.AppendFormat("{0} ({1}) ", Motor_Status_Enum_ToString(), base2Str);
+                else
+                    sb.Append(Motor_Status_Enum_ToString());
 
                 return sb.ToString();
             }
@@ -734,6 +761,17 @@ namespace SellaLia
         public override string ToString()
         {
             return ToString(ConvEnumStrEnum.Discription);
+        }
+        private static readonly string[] Status_Text = { "Start Up", "Power Up Tests", "Disabled", "Manual Test",
+            "Full Exhaust", "Pressure Low", "On Bumpers", "Below Low", "Low", "Below Normal", "Normal",
+            "Above Normal", "High", "Above High", "Manual Height", "Hold", "Preset" };
+        public unsafe virtual string ToString(ConvEnumStrEnum options)
+        {
+            string o = ((options & ConvEnumStrEnum.Long) == ConvEnumStrEnum.Long) ? Convert.ToString(*(byte*)System_Status) : null;
+
+            if ((options & ConvEnumStrEnum.Discription) == ConvEnumStrEnum.Discription)
+                return ((byte)Status < Status_Text.Length ? Status_Text[(byte)Status] : "Unknown") + (o != null ? " (" + o + ")" : "");
+            return o;
         }
 
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)

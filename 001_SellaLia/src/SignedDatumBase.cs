@@ -355,6 +355,26 @@ namespace SellaLia
             if (changed) { raise_Operation(this, Operation_Enum.Reverted); }
         }
 
+        /// <summary>
+        /// Commit Next Value to Last and tell the listeners if changed
+        /// </summary>
+        public virtual unsafe void Commit()
+        {
+            bool changed = false;
+            this.Commit_postpone(&changed);
+            this.Commit_finalize(changed);
+        }
+
+        /// <summary>
+        /// Revert Next Value to Last and tell the listeners if changed
+        /// </summary>
+        public virtual unsafe void Revert()
+        {
+            bool changed = false;
+            this.Revert_postpone(&changed);
+            this.Revert_finalize(changed);
+        }
+
         #region Comparators For converting pickled etc to one being deserialized to the other
 
         /// <summary>

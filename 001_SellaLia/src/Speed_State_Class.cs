@@ -45,11 +45,6 @@ namespace SellaLia
             Value = _The_Value;
         }
 
-        public Speed_State_Class(Speed_State_Enum _The_Value)
-        {
-            Value = (speed_state_e)_The_Value;
-        }
-
 
         public static bool operator == (Speed_State_Class A, Speed_State_Class B)
         {
@@ -82,7 +77,7 @@ namespace SellaLia
             if (((byte)options & (byte)ConvEnumStrEnum.AS_VALUE) != 0)
             {
                 var value = Speed_State;
-                o = Convert.ToString(value);
+                o = Convert.ToString((byte)value);
             }
             else
             {

@@ -17,7 +17,11 @@ namespace SellaLia {
         above_high          = 0x0D,
         manual_ht           = 0x0E,
         Hold                = 0x0F,
-        Preset              = 0x10
+        Preset              = 0x10,
+        // the resting positions of the height presets
+        Dead_Lowered        = low,
+        Dead_Standard       = normal,
+        Dead_Raised         = high
     };
 
     public enum mtr_dir_e   : byte
@@ -87,7 +91,8 @@ namespace SellaLia {
         EXIT_MODE       = 0x01,
         REBOOT          = 0x02,
         COM_SILENCE     = 0x03,
-        MOVE            = 0x04
+        MOVE            = 0x04,
+        Select_Command  = REBOOT    // the firmware loader's reset into the bootloader
     };
 
 }

@@ -174,10 +174,17 @@ namespace SellaLia
             set { the_TX_message = value; }
         }
 
+        public TX_Sched_Item_Send_Continuous_Class(ISV_Message Message_To_Send) : base(Message_To_Send)
+        {
+        }
 
         public override ISV_Message Run()
         {
-            return (base.Run());
+            // keeps going until its owner removes it (Send_Once's Run marks it removed)
+            bool removing = Remove;
+            ISV_Message message = base.Run();
+            Remove = removing;
+            return (message);
         }
 
         public override void Rx_Expected_Event(ISV_Message Rx_Message)

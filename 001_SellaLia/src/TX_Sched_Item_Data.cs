@@ -166,13 +166,19 @@ namespace SellaLia
             Get_Next_Message();
         }
 
+        // The scheduler item's own handling of an answer, for the upload, which replaces the reading above.
+        protected void Item_Rx_Expected_Event(ISV_Message Rx_Message)
+        {
+            base.Rx_Expected_Event(Rx_Message);
+        }
+
         //---------------------------------
         // run state events
         //---------------------------------
 
         public virtual void Cleanup()
         {
-            Datum_Convert_Interface.Commit_finalize(Datum_Array, Datum_Commit_Later, Start_i, End_i);
+            NVM_List.Commit_finalize(Datum_Array, Datum_Commit_Later, Start_i, End_i);
             if (the_TX_message != null)
                 if (((SV_Message)the_TX_message).the_tracking != null)
                     ((SV_Message)the_TX_message).the_tracking.TX_Message = null;
@@ -196,6 +202,41 @@ namespace SellaLia
             extended_error_message = "";
         }
 
+        /// <summary>Requests the datums after the last request (from Start_i at the start),
+        /// or finishes when they have all been read.</summary>
+        virtual protected void Get_Next_Message()
+        {
+            UInt16 next_i = (Action == Item_action_enum.Start) ? Start_i : (UInt16)(End_request_i + 1);
+            if (next_i > End_i)
+            {
+                Finished_Reason = Finished_Reason_Enum.Completed;
+                return;
+            }
+            Start_request_i = next_i;
+            if (request_data_read_message_packet == null)
+                the_TX_message = request_data_read_message_packet = new SV_Request_Data_Read_Message(DevID, Protocol_Option_Bits_e.Immediate_Response);
+            request_data_read_message_packet.Data_Type = Data_Type_Enum.NVM;
+            request_data_read_message_packet.Address = Datum_Array[Start_request_i].Address;
+            request_data_read_message_packet.Data_Count = Set_End_request_i(false);
+        }
+
+        /// <summary>Sets End_request_i to the last datum that follows Start_request_i in address
+        /// within 32 bytes (when writing, up to the next read-only one); returns the byte count.</summary>
+        protected byte Set_End_request_i(bool writing)
+        {
+            byte count = Datum_Array[Start_request_i].Data_Size;
+            End_request_i = Start_request_i;
+            while (End_request_i < End_i)
+            {
+                Datum_Convert_Interface last = Datum_Array[End_request_i], next = Datum_Array[End_request_i + 1];
+                if (next.Address != last.Address + last.Data_Size || count + next.Data_Size > 32 || (writing && next.Read_Only))
+                    break;
+                count += next.Data_Size;
+                ++End_request_i;
+            }
+            return count;
+        }
+
 
 
     }//end of TX_Sched_Item_Download_to_Datum_Array_Class
@@ -216,6 +257,16 @@ namespace SellaLia
 
         //SV_Message_Interface that specifies which requests data upload
         public SV_Request_Data_Write_Message request_data_write_message_packet;
+
+        public TX_Sched_Item_Upload_Datum_Array_Class(ID_types_e _Device_ID, Datum_Convert_Interface[] _Datum_Array)
+            : base(_Device_ID, _Datum_Array)
+        {
+        }
+
+        public TX_Sched_Item_Upload_Datum_Array_Class(ID_types_e _Device_ID, Datum_Convert_Interface[] _Datum_Array, bool[] writeEnabled)
+            : base(_Device_ID, _Datum_Array, writeEnabled)
+        {
+        }
 
 
         public override void set_array(ID_types_e _Device_ID, Datum_Convert_Interface[] _Datum_Array, bool[] writeEnabled)
@@ -255,7 +306,7 @@ namespace SellaLia
         //---------------------------------
         public override void Rx_Expected_Event(ISV_Message Last_Received_Message)
         {
-            base.Rx_Expected_Event(Last_Received_Message);
+            Item_Rx_Expected_Event(Last_Received_Message);
             if(NVM_List.Packet_Verify_Commit(Last_Received_Message, 0, Datum_Array, Start_request_i, Datum_Commit_Later))
                 Get_Next_Message();
             else
@@ -267,6 +318,23 @@ namespace SellaLia
             }
 
 
+        }
+
+        /// <summary>Writes the next values of the writable datums after the last request
+        /// (from Start_i at the start), or finishes when they have all been written.</summary>
+        protected override void Get_Next_Message()
+        {
+            if (Action == Item_action_enum.Start)
+                End_request_i = (UInt16)(Start_i - 1);
+            if (!Find_Upload_Start_i())
+            {
+                Finished_Reason = Finished_Reason_Enum.Completed;
+                return;
+            }
+            Set_End_request_i(true);
+            if (request_data_write_message_packet == null)
+                the_TX_message = request_data_write_message_packet = new SV_Request_Data_Write_Message(DevID, Protocol_Option_Bits_e.Immediate_Response);
+            NVM_List.Data_Array_To_Packet(Datum_Array, Start_request_i, End_request_i, ref request_data_write_message_packet, Datum_Value_Enum.Next_Value);
         }
 
         virtual protected bool Find_Upload_Start_i()

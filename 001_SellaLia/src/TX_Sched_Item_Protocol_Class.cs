@@ -166,7 +166,7 @@ namespace SellaLia
                     State = Protocol_State_Enum.Disabled;
                     break;
 
-                case Protocol_State_Enum.Repeating:
+                case Protocol_State_Enum.Continuous:
                     break;
 
                 default: /* cannot happen*/

@@ -188,6 +188,29 @@ namespace SellaLia
 
         } 
 
+        /// <summary>
+        /// Reads Next_Value from ByteArray[Offset] onwards, little-endian.
+        /// </summary>
+        public override void FromBytes(byte[] ByteArray, ushort Offset)
+        {
+            Next_Value = BitConverter.ToUInt32(ByteArray, Offset);
+        }
+
+        /// <summary>
+        /// Writes the requested value to ByteArray[Offset] onwards, little-endian.
+        /// </summary>
+        public override void ToBytes(byte[] ByteArray, ushort Offset, Datum_Value_Enum which)
+        {
+            switch (which) {
+                case (Datum_Value_Enum.Last_Value):
+                    BitConverter.GetBytes(this.The_Last_Value).CopyTo(ByteArray, Offset);
+                    break;
+                case (Datum_Value_Enum.Next_Value):
+                    BitConverter.GetBytes(this.The_Next_Value).CopyTo(ByteArray, Offset);
+                    break;
+            }
+        }
+
         #endregion
         #region Error Checking Conversions
         public override void generate_ErrorMessage_Generic() {
@@ -218,6 +241,17 @@ namespace SellaLia
             }
             else return false;
 
+        }
+
+        /// <summary>
+        /// Parse a decimal string into a value of this type.
+        /// </summary>
+        [return: MarshalAs(UnmanagedType.U1)]
+        public override bool ConvertStringTo(string InputString, ref uint ConvertedInput, ref string Warning)
+        {
+            if (UInt32.TryParse(InputString, out ConvertedInput)) { return true; }
+            Warning = String.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
+            return false;
         }
 
         /// <summary>

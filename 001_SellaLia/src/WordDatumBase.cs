@@ -109,6 +109,24 @@ namespace SellaLia
             }
         }
 
+        public override void FromBytes(Byte[] ByteArray, UInt16 Offset)
+        {
+            Next_Value = BitConverter.ToUInt16(ByteArray, Offset);
+        }
+
+        public override void ToBytes(Byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case (Datum_Value_Enum.Last_Value):
+                    BitConverter.GetBytes(The_Last_Value).CopyTo(ByteArray, Offset);
+                    break;
+                case (Datum_Value_Enum.Next_Value):
+                    BitConverter.GetBytes(The_Next_Value).CopyTo(ByteArray, Offset);
+                    break;
+            }
+        }
+
         public override void generate_ErrorMessage_Generic()
         {
             StringBuilder str = new StringBuilder();
@@ -129,6 +147,14 @@ namespace SellaLia
             }
             else
                 return false;
+        }
+
+        public override Boolean ConvertStringTo(String InputString, ref UInt16 ConvertedInput, ref String Warning)
+        {
+            if (UInt16.TryParse(InputString, out ConvertedInput))
+                return true;
+            Warning = String.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
+            return false;
         }
 
         public override String ToString(Datum_Value_Enum which)

@@ -142,6 +142,24 @@ namespace SellaLia
             }
         }
 
+        public override void FromBytes(byte[] ByteArray, UInt16 Offset)
+        {
+            Next_Value = BitConverter.ToInt16(ByteArray, Offset);
+        }
+
+        public override void ToBytes(byte[] ByteArray, UInt16 Offset, Datum_Value_Enum which)
+        {
+            switch (which)
+            {
+                case Datum_Value_Enum.Last_Value:
+                    BitConverter.GetBytes(The_Last_Value).CopyTo(ByteArray, Offset);
+                    break;
+                case Datum_Value_Enum.Next_Value:
+                    BitConverter.GetBytes(The_Next_Value).CopyTo(ByteArray, Offset);
+                    break;
+            }
+        }
+
         #region ErrorMessageValues
         public override void generate_ErrorMessage_Generic()
         {
@@ -167,6 +185,17 @@ namespace SellaLia
                 return true;
             }
 
+            return false;
+        }
+
+        [return: MarshalAs(UnmanagedType.U1)]
+        public override bool ConvertStringTo(string InputString, ref Int16 ConvertedInput, ref string Warning)
+        {
+            if (Int16.TryParse(InputString, out ConvertedInput))
+            {
+                return true;
+            }
+            Warning = String.Format("\"{0}\" is not a number.  {1}", InputString, Error_Message_Generic);
             return false;
         }
 

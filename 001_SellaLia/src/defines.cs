@@ -188,7 +188,7 @@ namespace SellaLia
             GC.SuppressFinalize(this);
         }
 
-        public static ID_types_enum Default_ID = ID_types_enum.ID_NONE;
+        public static ID_types_e Default_ID = ID_types_e.Undefined;
 
         //
         // When a message is copied into another message, make sure that the destination inherits what it needs
@@ -227,5 +227,109 @@ namespace SellaLia
             return ts.ToString();
         }
 
+        // Constructor 1, a new message of this class from the PC to _Dest
+        unsafe public SV_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, Response_Filter_Delegate Resp_Filter)
+            : this(Module1.anc((SV_Packet_Class*)Module1.@new(28u), (Packet_Data_Struct*)Module1.@new(49u)), Resp_Filter)
+        {
+            Format = Expected_Format;
+            MLength = Expected_MLength;
+            Sender_ID = ID_types_e.Diagnostic_Computer;
+            Next_ID = _Dest;
+            Protocol_Option_bits = _Protocol_Option;
+        }
+
+        // The header fields in the frame (layout in Native_Packet.cs)
+        unsafe protected byte* Frame { get { return (byte*)this.thePacket->data; } }
+        unsafe virtual public byte MLength { get { return (byte)(Frame[1] - 5); } set { Frame[1] = (byte)(value + 5); } }
+        unsafe virtual public Format_ID_e Format { get { return (Format_ID_e)Frame[2]; } set { Frame[2] = (byte)value; } }
+        unsafe virtual public ID_types_e Sender_ID { get { return (ID_types_e)(Frame[3] >> 4); } set { Frame[3] = (byte)(((byte)value << 4) | (Frame[3] & 0x0F)); } }
+        unsafe virtual public ID_types_e Next_ID { get { return (ID_types_e)(Frame[3] & 0x0F); } set { Frame[3] = (byte)((Frame[3] & 0xF0) | ((byte)value & 0x0F)); } }
+        unsafe virtual public byte Seq { get { return (byte)(Frame[4] >> 6); } set { Frame[4] = (byte)((value << 6) | (Frame[4] & 0x3F)); } }
+        unsafe virtual public Protocol_Option_Bits_e Protocol_Option_bits
+        { get { return (Protocol_Option_Bits_e)(Frame[4] & 0x3F); } set { Frame[4] = (byte)((Frame[4] & 0xC0) | ((byte)value & 0x3F)); } }
+
+        // A reply counts when it comes from the addressed device to the PC; message classes narrow the kind.
+        virtual public bool Default_Response_Filter(ISV_Message Message_Packet)
+        {
+            return Message_Packet.Sender_ID == Next_ID && Message_Packet.Next_ID == ID_types_e.Diagnostic_Computer;
+        }
+
+        // time stamp, acronym, sender, next, seq, options, MLength, the frame's bytes in hex (read back by Module1.anq)
+        unsafe virtual public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
+        {
+            string[] fields = { Get_Timestamp(), Message_Acronym, Sender_ID.ToString(), Next_ID.ToString(), Seq.ToString(),
+                ((byte)Protocol_Option_bits).ToString(), MLength.ToString(), new string(_ds30Loader_.Common.ring_extract(Frame, 0, (byte)(Frame[1] + 2))) };
+            return Module1.Return_CSV_Line(fields, (byte)fields.Length) + (full_line ? "" : ",");
+        }
+
+        // Copies the Template's packet (frame, sequence, time stamp) into this message's packet.
+        unsafe public void avi(ISV_Message Template)
+        {
+            Packet_Data_Struct* data = this.thePacket->data;
+            *this.thePacket = *Template.Packet;
+            this.thePacket->data = data;
+            *data = *Template.Packet->data;
+            if (the_Response_Filter == null)
+                the_Response_Filter = get_Default_Resp_Filter();
+        }
+
+        // The message class of a frame, by format and length; null when unknown.
+        public static unsafe Type Get_PM_Type(SV_Packet_Class* _Packet)
+        {
+            byte* frame = (byte*)_Packet->data;
+            byte mlength = (byte)(frame[1] - 5);
+            switch ((Format_ID_e)frame[2])
+            {
+                case Format_ID_e.Process_Packet_Message: if (mlength == 36) return typeof(SV_Process_Packet_Message); break;
+                case Format_ID_e.Vehicle_Data_Message: if (mlength == 24) return typeof(SV_Vehicle_Data_Message); break;
+                case Format_ID_e.Command_Message: if (mlength == 5) return typeof(SV_Command_Message); break;
+                case Format_ID_e.Protocol_Message: if (mlength == 0) return typeof(SV_Keep_Alive_Message); break;
+                case Format_ID_e.Request_Data_Read_Message: if (mlength == 8) return typeof(SV_Request_Data_Read_Message); break;
+                case Format_ID_e.Request_Data_Write_Message: if (mlength == 40) return typeof(SV_Request_Data_Write_Message); break;
+                case Format_ID_e.Data_Response_Message:
+                    if (mlength == 36) return typeof(SV_DR_Find_Center_Message);
+                    if (mlength == 40)
+                        return frame[5] == (byte)Data_Type_Enum.Special_Locations && frame[6] == (byte)Spec_Data_ID_e.Input_Values ? typeof(SV_DR_Input_Values_Message) : typeof(SV_Data_Response_Message);
+                    break;
+            }
+            return null;
+        }
+
+        // A message of the given class (from Get_PM_Type) over the packet; SV_Unconverted_Message for any other.
+        public static unsafe ISV_Message allocate_SV_Message(Type type, SV_Packet_Class* _Packet)
+        {
+            if (type == typeof(SV_Process_Packet_Message)) return new SV_Process_Packet_Message(_Packet);
+            if (type == typeof(SV_Vehicle_Data_Message)) return new SV_Vehicle_Data_Message(_Packet);
+            if (type == typeof(SV_Command_Message)) return new SV_Command_Message(_Packet);
+            if (type == typeof(SV_Keep_Alive_Message)) return new SV_Keep_Alive_Message(_Packet);
+            if (type == typeof(SV_Request_Data_Read_Message)) return new SV_Request_Data_Read_Message(_Packet);
+            if (type == typeof(SV_Request_Data_Write_Message)) return new SV_Request_Data_Write_Message(_Packet);
+            if (type == typeof(SV_DR_Find_Center_Message)) return new SV_DR_Find_Center_Message(_Packet);
+            if (type == typeof(SV_DR_Input_Values_Message)) return new SV_DR_Input_Values_Message(_Packet);
+            if (type == typeof(SV_Data_Response_Message)) return new SV_Data_Response_Message(_Packet);
+            return new SV_Unconverted_Message(_Packet);
+        }
+
+        // In network mode every message class waits as long as the NM relinquish message.
+        public static void Set_All_NM_Timeouts() { Set_All_Timeouts(true); }
+        public static void Set_All_Default_Timeouts() { Set_All_Timeouts(false); }
+
+        private static void Set_All_Timeouts(bool network_mode)
+        {
+            uint nm = SV_NM_Relinquish_Message.Default_Response_Timeout;
+            SV_Unconverted_Message.Response_Class_Timeout = network_mode ? nm : SV_Unconverted_Message.Default_Response_Timeout;
+            SV_Process_Packet_Message.Response_Class_Timeout = network_mode ? nm : SV_Process_Packet_Message.Default_Response_Timeout;
+            SV_Vehicle_Data_Message.Response_Class_Timeout = network_mode ? nm : SV_Vehicle_Data_Message.Default_Response_Timeout;
+            SV_Command_Message.Response_Class_Timeout = network_mode ? nm : SV_Command_Message.Default_Response_Timeout;
+            SV_Keep_Alive_Message.Response_Class_Timeout = network_mode ? nm : SV_Keep_Alive_Message.Default_Response_Timeout;
+            SV_Empty_Protocol_Message.Response_Class_Timeout = network_mode ? nm : SV_Empty_Protocol_Message.Default_Response_Timeout;
+            SV_Ping_Message.Response_Class_Timeout = network_mode ? nm : SV_Ping_Message.Default_Response_Timeout;
+            SV_Request_Data_Read_Message.Response_Class_Timeout = network_mode ? nm : SV_Request_Data_Read_Message.Default_Response_Timeout;
+            SV_Request_Data_Write_Message.Response_Class_Timeout = network_mode ? nm : SV_Request_Data_Write_Message.Default_Response_Timeout;
+            SV_Data_Response_Message.Response_Class_Timeout = network_mode ? nm : SV_Data_Response_Message.Default_Response_Timeout;
+            SV_DR_Input_Values_Message.Response_Class_Timeout = network_mode ? nm : SV_DR_Input_Values_Message.Default_Response_Timeout;
+            SV_DR_Find_Center_Message.Response_Class_Timeout = network_mode ? nm : SV_DR_Find_Center_Message.Default_Response_Timeout;
+            SV_Control_Motor_Test_Message.Response_Class_Timeout = network_mode ? nm : SV_Control_Motor_Test_Message.Default_Response_Timeout;
+        }
     }
 }
