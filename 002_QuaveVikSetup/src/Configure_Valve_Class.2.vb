@@ -7,10 +7,10 @@ Partial Public Class Configure_Valve_Class
     Protected WithEvents SI_Continuous As TX_Sched_Item_Send_Continuous_Class
 
     'Track last mode received in Process_Packet messages.
-    Protected previous_mode As System_Status_e = ERROR_MODE
+    Protected previous_mode As System_Status_e = System_Status_e.StartUp
 
 #Region "Valve Status Control"
-    Protected Configure_Status As Integer = CONFIGURE_STATUS_INIT
+    Protected Configure_Status As Integer = Configure_Valve_Enum.Configure_Valve_New
 
     Public Property Status As Configure_Valve_Enum
         Get
@@ -123,7 +123,7 @@ Partial Public Class Configure_Valve_Class
         Display_Settings()
 
         ' Set only after the polling item is scheduled and the settings are displayed.
-        Configure_Status = CONFIGURE_STATUS_CHANGE_MODE
+        Configure_Status = Configure_Valve_Enum.Configure_Valve_Complete
 
         COM_Manager.COM.Device_Found(Device_ID) = True
     End Sub
@@ -161,7 +161,7 @@ Partial Public Class Configure_Valve_Class
         Calculate_Points(Center_Top, 1, up_arrow_points, middle_points, down_arrow_points)
     End Sub
 
-    Protected Has_Shown As Boolean = False
+    Public Has_Shown As Boolean = False
 
     Protected Sub Configure_Valve_Class_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Shown
         Has_Shown = True
@@ -249,7 +249,7 @@ Partial Public Class Configure_Valve_Class
             Select Case Close_Flags.Reason
                 Case Close_Reason_Enum.User_Request, Close_Reason_Enum.MainForm_Request
                     Select Case Clear_Mode_Override()
-                        Case Progress_Enum.Completed
+                        Case Progress_Enum.Ok
                             ' A main-form request ends polling and closes; a user request only
                             ' hides the form so it can be reopened.
                             If Close_Flags.Reason = Close_Reason_Enum.MainForm_Request Then
@@ -301,7 +301,7 @@ Partial Public Class Configure_Valve_Class
                         Close_Flags.Processed_Mode_Override = True
                     Else
                         If Close_Flags.Reason = Close_Reason_Enum.Timeout Then
-                            MessageBox.Show("The QuaveVik " & Chr(34) & ID_Name_Text(Device_ID) & Chr(34) & " disconnected from the 485 network", "Valve Disconnected", MessageBoxButtons.OK, MessageBoxIcon.Error)
+                            MessageBox.Show("The QuaveVik " & Chr(34) & Datatypes.ID_Name_Text(Device_ID) & Chr(34) & " disconnected from the 485 network", "Valve Disconnected", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         End If
                     End If
 

@@ -16,8 +16,8 @@ Partial Public Class Configure_Valve_Class
         End If
     End Sub
     Private Sub Bool_Settings_Next_Changed_CB(ByVal datum As Datum_Convert_Interface)
-        Select Case datum
-            Case EnableRet2RH
+        Select Case True
+            Case datum Is EnableRet2RH
                 CbEnableRet2RH.Checked = EnableRet2RH.Next_Value
                 If EnableRet2RH.DidChange Then
                     ' No upload is scheduled when the upload item has not been created.
@@ -28,7 +28,7 @@ Partial Public Class Configure_Valve_Class
                         COM_Manager.TX_Scheduler.Schedule_Item(TXSI_EnableRet2RH_Upload)
                     End If
                 End If
-            Case Angle_Direction
+            Case datum Is Angle_Direction
                 ' A Next_Value of 0 checks rbAngle_Direction_C and 1 checks rbAngle_Direction_CC.
                 ' Any other value leaves both unchecked.
                 rbAngle_Direction_C.Checked = Angle_Direction.Next_Value = 0
@@ -154,8 +154,8 @@ Partial Public Class Configure_Valve_Class
     Protected Sub RideHeightTbxs_KeyUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles tbxStandardRideHeight.KeyUp, tbxRaisedHeight.KeyUp, tbxLoweredHeight.KeyUp
         Select Case e.KeyCode
             Case Keys.Enter
-                Select Case sender
-                    Case tbxStandardRideHeight
+                Select Case True
+                    Case sender Is tbxStandardRideHeight
                         ' Enter stores only when the value is valid and the button is enabled,
                         ' which means it has changed. The click handler is called with Nothing for
                         ' its event arguments.
@@ -164,13 +164,13 @@ Partial Public Class Configure_Valve_Class
                                 btnStoreStandardRideHeight_Click(sender, Nothing)
                             End If
                         End If
-                    Case tbxRaisedHeight
+                    Case sender Is tbxRaisedHeight
                         If Raised_Height_Abs.IsNextValid Then
                             If btnStoreRaisedHeight.Enabled Then
                                 btnStoreRaisedHeight_Click(sender, Nothing)
                             End If
                         End If
-                    Case tbxLoweredHeight
+                    Case sender Is tbxLoweredHeight
                         If Lowered_Height_Abs.IsNextValid Then
                             If btnStoreLoweredHeight.Enabled Then
                                 btnStoreLoweredHeightLimit_Click(sender, Nothing)
@@ -178,19 +178,19 @@ Partial Public Class Configure_Valve_Class
                         End If
                 End Select
             Case Else
-                Select Case sender
+                Select Case True
                     'If txt modified, Then attempt to process
-                    Case tbxStandardRideHeight
+                    Case sender Is tbxStandardRideHeight
                         ' Only edited text is parsed. FromString raises Next_Changed, which
                         ' updates validation and the store button.
                         If tbxStandardRideHeight.Modified Then
                             Standard_RH.FromString(tbxStandardRideHeight.Text)
                         End If
-                    Case tbxRaisedHeight
+                    Case sender Is tbxRaisedHeight
                         If tbxRaisedHeight.Modified Then
                             Raised_Height_Abs.FromString(tbxRaisedHeight.Text)
                         End If
-                    Case tbxLoweredHeight
+                    Case sender Is tbxLoweredHeight
                         If tbxLoweredHeight.Modified Then
                             Lowered_Height_Abs.FromString(tbxLoweredHeight.Text)
                         End If
@@ -233,7 +233,7 @@ Partial Public Class Configure_Valve_Class
     End Sub
     Protected Function Values_valid() As Boolean
         ' Values are valid only while updates are allowed and every absolute height parses.
-        If Configure_Status <> Status_Enum.update_allowed Then
+        If Configure_Status <> Configure_Valve_Enum.Configure_Valve_Complete Then
             Return False
         End If
         For Each datum In All_Ride_Heights_Abs
@@ -272,14 +272,14 @@ Partial Public Class Configure_Valve_Class
         End If
     End Sub
     Protected Sub Heights_Next_Changed_CB(ByVal datum As Datum_Convert_Interface)
-        Select Case datum
-            Case Standard_RH
+        Select Case True
+            Case datum Is Standard_RH
                 ' The text is not rewritten here, because the user is still typing. Only
                 ' validation and button state are refreshed.
                 Process_Height_TextModified(Standard_RH, tbxStandardRideHeight, btnStoreStandardRideHeight)
-            Case Raised_Height_Abs
+            Case datum Is Raised_Height_Abs
                 Process_Height_TextModified(Raised_Height_Abs, tbxRaisedHeight, btnStoreRaisedHeight)
-            Case Lowered_Height_Abs
+            Case datum Is Lowered_Height_Abs
                 Process_Height_TextModified(Lowered_Height_Abs, tbxLoweredHeight, btnStoreLoweredHeight)
         End Select
     End Sub
@@ -291,21 +291,21 @@ Partial Public Class Configure_Valve_Class
                 EndInvoke(Heights_Op_Invoke)
             End If
         End If
-        Select Case datum
-            Case Standard_RH
+        Select Case True
+            Case datum Is Standard_RH
                 'Create absolutes relative to new standard to emulate upload complete from device.
                 Raised_Height_Abs.Last_Value = Raised_Height_Rel.Last_Value + Standard_RH.Last_Value
                 Lowered_Height_Abs.Last_Value = Lowered_Height_Rel.Last_Value + Standard_RH.Last_Value
-            Case Raised_Height_Abs
+            Case datum Is Raised_Height_Abs
                 Raised_Height_Rel.Next_Value = Raised_Height_Abs.Last_Value - Standard_RH.Last_Value
-            Case Raised_Height_Rel
+            Case datum Is Raised_Height_Rel
                 ' A relative value from the device is turned back into an absolute and committed
                 ' at once, so that Last_Value matches what the device holds.
                 Raised_Height_Abs.Next_Value = Raised_Height_Rel.Last_Value + Standard_RH.Last_Value
                 Raised_Height_Abs.Commit()
-            Case Lowered_Height_Abs
+            Case datum Is Lowered_Height_Abs
                 Lowered_Height_Rel.Next_Value = Lowered_Height_Abs.Next_Value - Standard_RH.Last_Value
-            Case Lowered_Height_Rel
+            Case datum Is Lowered_Height_Rel
                 ' This mirrors the raised case: absolute equals relative plus standard, then
                 ' commit.
                 Lowered_Height_Abs.Next_Value = Lowered_Height_Rel.Last_Value + Standard_RH.Last_Value
@@ -322,8 +322,8 @@ Partial Public Class Configure_Valve_Class
     End Sub
 
     Private Sub Heights_Operation_CB(ByVal datum As Datum_Convert_Interface, ByVal op As Operation_Enum)
-        Select Case datum
-            Case Standard_RH
+        Select Case True
+            Case datum Is Standard_RH
                 'Update GUI
                 tbxStandardRideHeight.Text = Standard_RH.ToString
                 Process_Height_TextModified(Standard_RH, tbxStandardRideHeight, btnStoreStandardRideHeight)
@@ -331,10 +331,10 @@ Partial Public Class Configure_Valve_Class
                 Process_Height_TextModified(Raised_Height_Abs, tbxRaisedHeight, btnStoreRaisedHeight)
                 tbxLoweredHeight.Text = Lowered_Height_Abs.ToString
                 Process_Height_TextModified(Lowered_Height_Abs, tbxLoweredHeight, btnStoreLoweredHeight)
-            Case Raised_Height_Abs
+            Case datum Is Raised_Height_Abs
                 tbxRaisedHeight.Text = Raised_Height_Abs.ToString
                 Process_Height_TextModified(Raised_Height_Abs, tbxRaisedHeight, btnStoreRaisedHeight)
-            Case Lowered_Height_Abs
+            Case datum Is Lowered_Height_Abs
                 tbxLoweredHeight.Text = Lowered_Height_Abs.ToString
                 Process_Height_TextModified(Lowered_Height_Abs, tbxLoweredHeight, btnStoreLoweredHeight)
         End Select

@@ -276,6 +276,44 @@ Partial Public Class Configure_Valve_Class
 
   End Sub
 
+  Protected Sub Display_Monitor(ByVal Next_Message As SV_Process_Packet_Message, ByVal Prev_Message As SV_Process_Packet_Message)
+    ' Fills the monitor panel. Without a previous packet (first packet, tab change) every field is
+    ' rewritten; otherwise a text is only rewritten when its value changed.
+    Dim all As Boolean = IsNothing(Prev_Message)
+    Dim next_height As Height_Enum = Height_Enum.Level
+
+    With Next_Message
+
+      Update_Flag_Field(tindEngineRunning, .Control_Flags.engine_running)
+      Update_Flag_Field(tindRaiseSwitch, .Control_Flags.raise_input)
+      Update_Flag_Field(tindDumpSwitch, .Control_Flags.dump_input)
+      Update_Flag_Field(tindFault, .Fault_Codes.Value <> 0)
+
+      update_text_On_Change(all OrElse .Speed_State <> Prev_Message.Speed_State, tbxSpeed_State, .Speed_State.ToString)
+      update_text_On_Change(all OrElse .Valve_Voltage.Value <> Prev_Message.Valve_Voltage.Value, tbxVpow, .Valve_Voltage.Voltage.ToString("F1"))
+      update_text_On_Change(all OrElse .Lever_Angle <> Prev_Message.Lever_Angle, tbxLeverAngle, .Lever_Angle.ToString("F1"))
+      update_text_On_Change(all OrElse .Current_Mode <> Prev_Message.Current_Mode, tbxCurrentMode, .Current_Mode.ToString)
+
+      'mode overridden by the 485 datalink or by J1939
+      Update_Flag_Field(tbxModeOvrdDatalink, .Current_Mode.Mode_Override = Mode_Ovrrd_Stat_e.RS485)
+      Update_Flag_Field(tbxModeOvrdJ1939, .Current_Mode.Mode_Override = Mode_Ovrrd_Stat_e.J1939)
+
+      'the arrows show the valve filling (up), exhausting (down) or holding (level)
+      If .Current_Status.Valve_Filling Then
+        next_height = Height_Enum.Up
+      ElseIf .Current_Status.Valve_Exhausting Then
+        next_height = Height_Enum.Down
+      End If
+
+    End With
+
+    If all OrElse next_height <> Next_Height_Current Then
+      Next_Height_Current = next_height
+      gbValve_Operation.Invalidate()
+    End If
+
+  End Sub
+
 #End Region
 
 #Region "Service Tool Status"
@@ -345,6 +383,20 @@ Partial Public Class Configure_Valve_Class
 #Region "Cab Control Manual Mode"
 
 #Region "Cab Control Mode"
+  Protected Sub Mode_Override_Init(ByVal ID As ID_types_e)
+    ' The mode and exit-mode commands and their send-once items, and the dialog that takes the
+    ' valve back to cab control.
+    Set_Req_System_Mode_Packet = New SV_Command_Message(ID, Protocol_Option_Bits_e.Immediate_Response, cmnd_type_e.MODE)
+    TXSI_Set_Req_System_Mode = New TX_Sched_Item_Send_Once_Class(Set_Req_System_Mode_Packet)
+
+    Exit_System_Mode_Packet = New SV_Command_Message(ID, Protocol_Option_Bits_e.Immediate_Response, cmnd_type_e.EXIT_MODE)
+    TXSI_Exit_System_Mode = New TX_Sched_Item_Send_Once_Class(Exit_System_Mode_Packet)
+
+    Undo_Mode_Override = New Undo_Mode_Ovrd_Form(SI_Continuous, TXSI_Exit_System_Mode)
+
+    cab_control_mode = Cab_Control_Enum.Normal
+  End Sub
+
   Protected Sub allow_mode_override(ByVal enable As Boolean)
     gbCabControl.Enabled = enable
   End Sub

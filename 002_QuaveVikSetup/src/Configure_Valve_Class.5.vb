@@ -10,6 +10,7 @@ Partial Public Class Configure_Valve_Class
     Public Sub NVM_Init()
         ' The version is downloaded alone first because NVM_List.Allocate needs it to pick the
         ' layout for the data download.
+        NVM_Version = NVM_List.EEPROM_Format()
         NVM_Version_SI = New TX_Sched_Item_Download_to_Datum_Array_Class(Device_ID, {NVM_Version})
         NVM_SI = New TX_Sched_Item_Download_to_Datum_Array_Class
 
@@ -120,7 +121,6 @@ Partial Public Class Configure_Valve_Class
         Angle_Center = NVM.NVM_Datum_Array(Angle_Center_Index)
 
         ' Layout 2 and later starts with "Dump Spd Limit", which shifts every later index by one.
-        ' It also names the week field "Mfg Week/Year" instead of "Mfg Week/Line".
         If (2 <= NVM.SupportedFormat) Then
             If Not (NVM.Find({"Dump Spd Limit",
                              "Serial Number", "Mfg Week/Year", "Board Lot", "Board PN",
@@ -159,7 +159,7 @@ Partial Public Class Configure_Valve_Class
             EnableRet2RH = WritableData(4)
 
         Else
-            If Not (NVM.Find({"Serial Number", "Mfg Week/Line", "Board Lot", "Board PN",
+            If Not (NVM.Find({"Serial Number", "Mfg Week/Year", "Board Lot", "Board PN",
                          "Software PN", "Software Suffix",
                          "Valve Part No", "Valve Suffix", "Lever Length"}, temp_list, Error_Message)) Then
                 Throw New ApplicationException(Error_Message)

@@ -975,7 +975,6 @@ Partial Class Configure_Valve_Class
         '
         'ErrorProvider_Ok
         '
-        Me.ErrorProvider_Ok.BlinkRate = 0
         Me.ErrorProvider_Ok.BlinkStyle = System.Windows.Forms.ErrorBlinkStyle.NeverBlink
         Me.ErrorProvider_Ok.ContainerControl = Me
         Me.ErrorProvider_Ok.Icon = CType(resources.GetObject("ErrorProvider_Ok.Icon"), System.Drawing.Icon)

@@ -45,7 +45,7 @@ Partial Public Class Configure_Valve_Class
     ''' Public so that the owner of this form can subscribe to it. Raising this event does not by
     ''' itself cancel or carry out a close.
     ''' </summary>
-    Public Event FormNotClosing As FormNotClosingEventHandler
+    Public Event FormNotClosing As FormNotClosing_Delegate
 
     ''' <summary>
     ''' Prefix for debug output from this form, so its messages can be told apart from those of
@@ -78,7 +78,7 @@ Partial Public Class Configure_Valve_Class
     Private up_arrow_points As PointF()
     Private middle_points As PointF()
     Private down_arrow_points As PointF()
-    Private ArrowPen As Pen
+    Private ArrowPen As New Pen(Color.Black)
 
     'Variable to store previous valve mode
     Private Last_PP_Message As SV_Process_Packet_Message
@@ -92,7 +92,7 @@ Partial Public Class Configure_Valve_Class
     ''' </summary>
     Dim Next_Height_Current As Height_Enum
 
-    Protected Index_to_Faultcodes_Dict As Dictionary(Of Integer, Faultcodes_Enum)
+    Protected Index_to_Faultcodes_Dict As New Dictionary(Of Integer, Faultcodes_Enum)
     Protected Set_Req_System_Mode_Packet As SV_Command_Message
     ''' <summary>
     ''' This send-once item is paired with the packet declared just above it. The pair for leaving

@@ -42,7 +42,7 @@ Partial Public Class frmQuaveVikSetupMain
     ''' </summary>
     ''' <param name="FormClosed_CB"></param>
     ''' <remarks></remarks>
-    Protected Sub Undo_Waiting_For_FormClosed(ByVal FormClosed_CB As FormClosedEventHandler, ByVal FormNotClosing_CB As Configure_Valve_Class.FormNotClosingEventHandler)
+    Protected Sub Undo_Waiting_For_FormClosed(ByVal FormClosed_CB As FormClosedEventHandler, ByVal FormNotClosing_CB As Configure_Valve_Class.FormNotClosing_Delegate)
         ' Passing Nothing for either argument skips that handler.
         Close_Flags.Waiting_For_Form = False
         For Each valve As Configure_Valve_Class In Configure_Valve
@@ -57,7 +57,7 @@ Partial Public Class frmQuaveVikSetupMain
         Next
     End Sub
 
-    Protected Function Waiting_For_FormClosed(ByVal FormClosed_CB As FormClosedEventHandler, ByVal FormNotClosing_CB As Configure_Valve_Class.FormNotClosingEventHandler) As Boolean
+    Protected Function Waiting_For_FormClosed(ByVal FormClosed_CB As FormClosedEventHandler, ByVal FormNotClosing_CB As Configure_Valve_Class.FormNotClosing_Delegate) As Boolean
         Dim Waiting_For_Close As Boolean = False
         ' Windows that were never shown are dropped from the array, and handlers are added only to
         ' shown ones. Returns True if any shown window must be waited for.
@@ -122,7 +122,7 @@ Partial Public Class frmQuaveVikSetupMain
                 Case COM_Close_Reason_Enum.Open
                     COM_Manager.setShutdown()
                     Exit Sub
-                Case COM_Close_Reason_Enum.AccessDenied, COM_Close_Reason_Enum.ReadError, COM_Close_Reason_Enum.WriteError
+                Case COM_Close_Reason_Enum.AccessDenied, COM_Close_Reason_Enum.Read_Error, COM_Close_Reason_Enum.Write_Error
                     MessageBox.Show(Me, "Port " & COM_Dialog.COM.Last_COM_Port_Used & " communications error " & [Enum].GetName(GetType(COM_Close_Reason_Enum), Close_Flags.COM_Close_Reason), "Port " & COM_Dialog.COM.Last_COM_Port_Used & " communications error", MessageBoxButtons.OK, MessageBoxIcon.Error)
             End Select
             Call finish_485_Dispose()
@@ -736,7 +736,7 @@ Partial Public Class frmQuaveVikSetupMain
     Private dumpfpath As String
     Protected UploadValves_filepath As String = Nothing
     Private UploadValves_changed As Boolean
-    Private loader_gui As New Firmware_Loader(My.Settings.firmware_dir, Nothing, Nothing)
+    Private loader_gui As New Firmware_Loader(My.Settings.firmware_dir, AddressOf tsmiLF_Ignore_485_COM, Nothing)
     Private TX_Cmd_Sched_Item As TX_Sched_Item_Send_Once_Class
 
     Protected Sub MenuItems_Init()
@@ -977,7 +977,7 @@ Partial Public Class frmQuaveVikSetupMain
             If Device_ID = CType(255, ID_types_e) Then
                 loader_gui.clear_device()
             Else
-                loader_gui.device = Device_ID
+                loader_gui.set_device(Device_ID)
             End If
             loader_gui.COM_485 = COM_Manager
             loader_gui.Desktop_X = DesktopLocation.X + 10
