@@ -434,7 +434,8 @@ namespace SellaLia
 		protected void Finished_Callback()
 		{
 			this.COM_Manager = null;
-			this.DialogResult = this.Finished_result;
+			// Posted: it comes from the COM thread or from inside Shown, where Mono's modal loop misses it
+			this.BeginInvoke(new MethodInvoker(delegate { this.DialogResult = this.Finished_result; }));
 		}
 
 		protected void WaitOnController_Rx(ISI_Finished SI, ISV_Message Rx_Message)
@@ -521,6 +522,8 @@ namespace SellaLia
 
 		private void Firmware_Loader_Shown(object sender, EventArgs e)
 		{
+			// Mono's ShowDialog keeps the last result, which would hold back the loader's events
+			this.DialogResult = DialogResult.None;
 			this._COM_Reopened = true;
 			this.pbLoad.Value = this.pbLoad.Minimum;
 			bool flag = this.Command_Message_Packet.Next_ID != ID_types_e.Diagnostic_Computer;

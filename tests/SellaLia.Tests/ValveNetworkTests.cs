@@ -13,7 +13,8 @@ using Xunit;
 // arguments (valve IDs and options, see stubs/ValveNetwork/Program.cs); Dispose kills both.
 public class Valve_Network : IDisposable
 {
-    readonly Process socat, valves;
+    readonly Process socat;
+    public readonly Process valves;
 
     public Valve_Network(string pc_port, string arguments)
     {
