@@ -115,6 +115,15 @@ namespace ValveNetwork
                 valves[(ID_types_e)id] = new Simulated_Valve_Class((ID_types_e)id, (ushort)(id == sw16056 ? 16056 : 16060));
                 faults.TryGetValue(id, out valves[(ID_types_e)id].Fault_Codes);
             }
+            // Warm up: the runtime compiles the command path on its first use, too slowly for the
+            // 10 ms the PC waits for a command's answer. EXIT_MODE leaves a resting valve as it is.
+            foreach (Simulated_Valve_Class valve in valves.Values)
+            {
+                SV_Message warm_up = valve.Answer(new SV_Command_Message(valve.ID, Protocol_Option_Bits_e.None, cmnd_type_e.EXIT_MODE));
+                warm_up.setAsTransmitted();
+                warm_up.Dispose();
+                break;
+            }
             Port_Class port = new Port_Class(args[0]);
             Packet_Builder_Class builder = new Packet_Builder_Class();
             Console.WriteLine("ValveNetwork (device stand-in) on {0}, valves {1}: ready", args[0], string.Join(" ", ids));
