@@ -27,7 +27,7 @@ namespace ds30Loader
         [DllImport("libc")]
         private static extern IntPtr write(int fd, byte[] buffer, IntPtr count);
 
-        [DllImport("libc")]
+        [DllImport("libc", SetLastError = true)]
         private static extern int poll(ref pollfd fds, uint nfds, int timeout);
 
         [DllImport("libc")]
@@ -45,7 +45,7 @@ namespace ds30Loader
         [DllImport("libc")]
         private static extern int tcflush(int fd, int queue);
 
-        private const int O_RDWR = 2, O_NOCTTY = 0x100, TCSANOW = 0, TCIOFLUSH = 2, POLLIN = 1;
+        private const int O_RDWR = 2, O_NOCTTY = 0x100, TCSANOW = 0, TCIOFLUSH = 2, POLLIN = 1, EINTR = 4;
 
         private int fd = -1;
 
@@ -95,7 +95,13 @@ namespace ds30Loader
         {
             pollfd p = new pollfd { fd = fd, events = POLLIN };
             byte[] b = new byte[1];
-            if (poll(ref p, 1, timeout) > 0 && (long)read(fd, b, (IntPtr)1) == 1)
+            // The runtime's signals interrupt poll (EINTR): wait again for the time that is left.
+            System.Diagnostics.Stopwatch waited = System.Diagnostics.Stopwatch.StartNew();
+            int ready;
+            while ((ready = poll(ref p, 1, Math.Max(0, timeout - (int)waited.ElapsedMilliseconds))) < 0 && Marshal.GetLastWin32Error() == EINTR)
+            {
+            }
+            if (ready > 0 && (long)read(fd, b, (IntPtr)1) == 1)
             {
                 return b[0];
             }
