@@ -76,7 +76,7 @@ Partial Public Class Configure_Valve_Class
         ' Raised height bounds follow the ride height, using the pending value when valid and
         ' otherwise the stored one. The minimum is 5 above it and the maximum is
         ' Standard_RH.Default_Maximum above it. With a ride height of 100 the minimum is 105.
-        Raised_Height_Rel.Set_Min_Max(
+        Raised_Height_Abs.Set_Min_Max(
             Function()
                 If Standard_RH.IsNextValid Then
                     Return Standard_RH.Next_Value + 5.0R

@@ -89,6 +89,15 @@ Partial Public Class Configure_Valve_Class
         ' If Modified stayed True, the next KeyUp would parse the text again through FromString.
         tbx.Modified = False    'Flag to process modified text - set false to prevent recursion
     End Sub
+    Protected Sub Process_Height_Text(ByVal Height_Datum As SWord_F_Datum, ByVal tbx As TextBox, ByVal btn As Button)
+        ' Text that is not a number leaves the datum as it was and only sets its error message.
+        If Height_Datum.FromString(tbx.Text) Then
+            Process_Height_TextModified(Height_Datum, tbx, btn)
+        Else
+            validate_tbx(tbx, False, Height_Datum.Last_Error_Message)
+            btn.Enabled = False
+        End If
+    End Sub
     Protected Function Height_Delta_Acceptable(ByVal Height_Setting As SWord_F_Datum) As Boolean
         Const threshold As Double = 2.0
         Dim delta As Double
@@ -182,17 +191,18 @@ Partial Public Class Configure_Valve_Class
                     'If txt modified, Then attempt to process
                     Case sender Is tbxStandardRideHeight
                         ' Only edited text is parsed. FromString raises Next_Changed, which
-                        ' updates validation and the store button.
+                        ' updates validation and the store button; text that is not a number
+                        ' raises nothing, so Process_Height_Text shows that error itself.
                         If tbxStandardRideHeight.Modified Then
-                            Standard_RH.FromString(tbxStandardRideHeight.Text)
+                            Process_Height_Text(Standard_RH, tbxStandardRideHeight, btnStoreStandardRideHeight)
                         End If
                     Case sender Is tbxRaisedHeight
                         If tbxRaisedHeight.Modified Then
-                            Raised_Height_Abs.FromString(tbxRaisedHeight.Text)
+                            Process_Height_Text(Raised_Height_Abs, tbxRaisedHeight, btnStoreRaisedHeight)
                         End If
                     Case sender Is tbxLoweredHeight
                         If tbxLoweredHeight.Modified Then
-                            Lowered_Height_Abs.FromString(tbxLoweredHeight.Text)
+                            Process_Height_Text(Lowered_Height_Abs, tbxLoweredHeight, btnStoreLoweredHeight)
                         End If
                 End Select
         End Select
@@ -255,12 +265,10 @@ Partial Public Class Configure_Valve_Class
         'create Recalibration window, passing desired std height as parameter
         ' -- which brings up Cab & Actuator setup forms)
         Dim Dlg As New frmAngCenterCal(SI_Continuous, Angle_Center, COM_Manager, Convert.ToSingle(stds_height))  'This will only work if the Cab level has not marked Recal complete
-        ' Hide is needed before ShowDialog, which cannot be called on a form that is already
-        ' visible. The location is set in between so the modal dialog opens 10 pixels right of and
-        ' below this form.
-        Dlg.Show()     'Show before hiding, as shown member is false, so the dialog is considered to be already "closed".
+        ' The dialog's StartPosition is Manual, so the modal dialog opens 10 pixels right of and
+        ' below this form. (Showing and hiding it first to place it leaves the modal dialog
+        ' disabled under Mono.)
         Dlg.SetDesktopLocation(Me.DesktopLocation.X + 10, Me.DesktopLocation.Y + 10)
-        Dlg.Hide()
         Dlg.ShowDialog()
     End Sub
     Protected Sub Heights_Next_Changed_Invoke(ByVal datum As Datum_Convert_Interface) Handles Standard_RH.Next_Changed, Raised_Height_Abs.Next_Changed, Lowered_Height_Abs.Next_Changed

@@ -41,6 +41,8 @@ Public Class Undo_Mode_Ovrd_Form
     Private Sub Undo_Mode_Ovrd_Form_Shown(sender As Object, e As EventArgs) Handles Me.Shown
 
         HasShown = True
+        ' Mono's ShowDialog keeps the result of the previous showing; the dialog is shown again.
+        DialogResult = Windows.Forms.DialogResult.None
         manage_Handlers(True)
         btnOk.Enabled = True
         btnCancel.Enabled = True

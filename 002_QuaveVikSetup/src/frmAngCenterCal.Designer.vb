@@ -144,6 +144,7 @@ Partial Class frmAngCenterCal
         Me.MaximizeBox = False
         Me.MinimizeBox = False
         Me.Name = "frmAngCenterCal"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual
         Me.Text = "Recalibrate Valve"
         Me.ResumeLayout(False)
         Me.PerformLayout()

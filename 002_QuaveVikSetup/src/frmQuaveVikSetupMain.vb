@@ -415,7 +415,9 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub Device_Checked_Invoke(ByVal Device_ID As ID_types_e, ByVal found As Boolean)
         Static LastMethodinvoke As IAsyncResult = Nothing
-        If IsNothing(LastMethodinvoke) = False AndAlso LastMethodinvoke.IsCompleted = False Then
+        ' Called on the UI thread too (Close_Hidden_Valves). There the call is only queued behind
+        ' the pending one: Mono's EndInvoke does not run queued calls, so it would wait forever.
+        If IsNothing(LastMethodinvoke) = False AndAlso LastMethodinvoke.IsCompleted = False AndAlso InvokeRequired Then
             EndInvoke(LastMethodinvoke)
         End If
         Static l As New Device_Found_Delegate(AddressOf Device_Checked_CB)

@@ -146,6 +146,8 @@ namespace ValveNetwork
                     {
                         answer.setAsTransmitted();
                         byte* frame = (byte*)answer.Packet->data;
+                        // answered at the pace of the RS-485 line: 10 bits a byte at 38400 baud
+                        System.Threading.Thread.Sleep((frame[1] + 2) * 10000 / 38400);
                         port.Write(frame, frame[1] + 2u);
                         answer.Dispose();
                     }
