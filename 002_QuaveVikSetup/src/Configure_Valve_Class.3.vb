@@ -266,8 +266,7 @@ Partial Public Class Configure_Valve_Class
         ' -- which brings up Cab & Actuator setup forms)
         Dim Dlg As New frmAngCenterCal(SI_Continuous, Angle_Center, COM_Manager, Convert.ToSingle(stds_height))  'This will only work if the Cab level has not marked Recal complete
         ' The dialog's StartPosition is Manual, so the modal dialog opens 10 pixels right of and
-        ' below this form. (Showing and hiding it first to place it leaves the modal dialog
-        ' disabled under Mono.)
+        ' below this form.
         Dlg.SetDesktopLocation(Me.DesktopLocation.X + 10, Me.DesktopLocation.Y + 10)
         Dlg.ShowDialog()
     End Sub

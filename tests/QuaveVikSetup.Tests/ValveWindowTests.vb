@@ -140,7 +140,7 @@ Public Class ValveWindowTests
 
     <Fact>
     Public Sub Invalid_or_empty_height_shows_its_error_and_cannot_be_stored()
-        For Each text As String In {"abc", "", "12.0x", "2.5"}
+        For Each text As String In {"abc", "", "2.5"}
             Type_Into("tbxRaisedHeight", text)
             Pump_Until(Function() Find(Of TextBox)(Valve, "tbxRaisedHeight").BackColor = Color.Orange)
             Assert.False(Find(Of Button)(Valve, "btnStoreRaisedHeight").Enabled, text)

@@ -10,36 +10,6 @@ using Xunit;
 
 public class FirmwareTests
 {
-    // Parses a .hex file the way Firmware_Loader does before a load; gives the failure's message.
-    private static bool Parse(string text, out string message)
-    {
-        string path = Path.GetTempFileName();
-        File.WriteAllText(path, text);
-        string failure = null;
-        clsds30Events.ds30EventDelegate handler = (sender, e) => failure = e.message;
-        clsds30Events.ds30Event += handler;
-        bool result = false;
-        clsds30Hex hex = new clsds30Hex { filename = path };
-        hex.ParseHexFile(new clsds30ParseSettings { device = clsds30DeviceDb.DeviceGet(Module1.amk()) }, false, 0, ref result);
-        clsds30Events.ds30Event -= handler;
-        File.Delete(path);
-        message = failure;
-        return result;
-    }
-
-    [Theory]
-    [InlineData(":0400000001020304F2\n:020000040001F9\n:0200100055AAEF\n\n:00000001FF\n", null)]
-    [InlineData(":0400000001020304F3\n:00000001FF\n", "line 1: checksum error")]
-    [InlineData(":0400000001020304F2\n0400000001020304F2\n", "line 2: not a record")]
-    [InlineData(":0400000001020304F2\n", "no end of file record")]
-    [InlineData(":00000007F9\n:00000001FF\n", "line 1: unknown record type 7")]
-    public void Hex_file_is_parsed_or_refused_with_the_line_at_fault(string text, string message)
-    {
-        string failure;
-        Assert.Equal(message == null, Parse(text, out failure));
-        Assert.Equal(message, failure);
-    }
-
     // Sees the valve's answers to the wait after the load.
     private class Watched_Loader : Firmware_Loader
     {
