@@ -174,6 +174,9 @@ namespace SellaLia {
 			Last_COM_Port_Used = port;
 			Last_COM_Error = null;
 			COM_Close_Reason = COM_Close_Reason_Enum.None;
+			// nothing sent on a closed port is still awaited
+			Is_Our_Turn = true;
+			TX_Msg_Track.TX_Message = null;
 			packet_builder.noise_obj = (Rx_Noise_Class*)Module1.@new((uint)sizeof(Rx_Noise_Class));
 			packet_builder.ClearState();
 			hCOMPort = _ds30Loader_.Common.CreateFile(port);
@@ -237,6 +240,7 @@ namespace SellaLia {
 		// The accepted bytes and on-time answers, for the statistics events the RX scheduler raises now and then.
 		public unsafe void Raise_Statistics_Events() {
 			PC_Rx_OnTime_update();
+			Module1.amr(packet_builder.PC_Acc_Bytes_Stat);
 			raise_PC_Accepted_Bytes_Event(good_byte_percent);
 			raise_PC_RX_OnTime_Event(PC_Rx_OnTime_Stat->Device_Percentages());
 		}

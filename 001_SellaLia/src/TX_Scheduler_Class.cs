@@ -1,5 +1,7 @@
 // The transmit half of the COM thread: sends the scheduled items in turn (round robin, ignored
 // items skipped), waits for each exchange to be answered or time out, resends or finishes it.
+// A download or upload keeps its turn until it is done, so the items of a load finish in the
+// order they were scheduled (LoadValvesClassBase reports when the last one finishes).
 using System.Collections.Generic;
 
 namespace SellaLia
@@ -90,6 +92,8 @@ namespace SellaLia
                             current_item.Rx_Timed_Out = false;
                             TX_State = TX_State_Enum.TX;
                         }
+                        else if (!current_item.Remove && current_item is TX_Sched_Item_Download_to_Datum_Array_Class)
+                            TX_State = TX_State_Enum.TX;
                         else
                             TX_State = TX_State_Enum.Manage_List;
                         break;
@@ -115,6 +119,8 @@ namespace SellaLia
                 {
                     ITX_Scheduler_Item item = item_list[i];
                     item_list.RemoveAt(i);
+                    if (i < next_index)
+                        --next_index;
                     finish(item);
                 }
             }

@@ -738,7 +738,7 @@ Partial Public Class frmQuaveVikSetupMain
     Private dumpfpath As String
     Protected UploadValves_filepath As String = Nothing
     Private UploadValves_changed As Boolean
-    Private loader_gui As New Firmware_Loader(My.Settings.firmware_dir, AddressOf tsmiLF_Ignore_485_COM, Nothing)
+    Private loader_gui As New Firmware_Loader(My.Settings.firmware_dir, Nothing, Nothing)
     Private TX_Cmd_Sched_Item As TX_Sched_Item_Send_Once_Class
 
     Protected Sub MenuItems_Init()

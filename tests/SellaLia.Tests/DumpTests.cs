@@ -56,7 +56,7 @@ public class DumpTests
         Assert.Equal(Values(saved[5], Datum_Value_Enum.Last_Value), Values(read[5], Datum_Value_Enum.Last_Value));
     }
 
-    // Marks "Angle Direction" of the first valve (set to 0) and "Dump Spd Limit" of the second (set to 20) for writing.
+    // Marks "Angle Direction" (set to 0) and "Dump Spd Limit" (set to 20) of the first valve and "Dump Spd Limit" of the second for writing.
     static void MarkRows(string csv)
     {
         var lines = File.ReadAllLines(csv).Select(line => line.Split(',')).ToArray();
@@ -64,6 +64,8 @@ public class DumpTests
         string[] direction = lines.Single(c => c[0] == "Angle Direction"), limit = lines.Single(c => c[0] == "Dump Spd Limit");
         direction[1] = "0";
         direction[2] = "y";
+        limit[1] = "20";
+        limit[2] = "y";
         limit[3] = "20";
         limit[4] = "y";
         File.WriteAllLines(csv, lines.Select(c => string.Join(",", c)));
@@ -101,8 +103,8 @@ public class DumpTests
         live[5].Find("Dump Spd Limit", ref limit);
         live[3].Find("Angle Direction", ref direction);
         Assert.Equal(new[] { (int)limit }, Enumerable.Range(0, writeEnabled[5].Length).Where(i => writeEnabled[5][i]));
-        Assert.Equal(new[] { (int)direction }, Enumerable.Range(0, writeEnabled[3].Length).Where(i => writeEnabled[3][i]));
-        Assert.Equal(new[] { (int)direction }, Differences(before, Values(live[3], Datum_Value_Enum.Next_Value)));
+        Assert.Equal(new[] { (int)limit, (int)direction }, Enumerable.Range(0, writeEnabled[3].Length).Where(i => writeEnabled[3][i]));
+        Assert.Equal(new[] { (int)limit, (int)direction }, Differences(before, Values(live[3], Datum_Value_Enum.Next_Value)));
         Assert.Equal("0", live[3].NVM_Datum_Array[direction].ToString(Datum_Value_Enum.Next_Value));
         Assert.Equal("20", live[5].NVM_Datum_Array[limit].ToString(Datum_Value_Enum.Next_Value));
     }
@@ -149,16 +151,17 @@ public class DumpTests
                 Assert.True(DumpRoutines.file_vs_network(file.Devices_Available, found, ref error), error);
                 var writeEnabled = DumpRoutines.AllocDevWriteEnArr();
                 Assert.True(file.read(valves, ref writeEnabled, ref error, ref changed), error);
-                var uploaded = new TaskCompletionSource<UploadValvesClass>();
-                Assert.True(new UploadValvesClass(com_485, found, upload => uploaded.SetResult(upload)).start(valves, writeEnabled, ref error), error);
+                // valve 10 takes two writes, valve 12 one: the callback comes when both are done
+                var uploaded = new TaskCompletionSource<string>();
+                Assert.True(new UploadValvesClass(com_485, found, upload => uploaded.SetResult(upload.Status[10] + " " + upload.Status[12] + upload.ErrorMessage)).start(valves, writeEnabled, ref error), error);
                 Assert.True(uploaded.Task.Wait(20000), "upload not finished");
-                Assert.Equal("", uploaded.Task.Result.ErrorMessage);
+                Assert.Equal("Succeeded Succeeded", uploaded.Task.Result);
 
                 NVM_List[] after = Download(com_485, found);
                 ushort limit = 0, direction = 0;
                 after[12].Find("Dump Spd Limit", ref limit);
                 after[10].Find("Angle Direction", ref direction);
-                Assert.Equal(new[] { (int)direction }, Differences(before10, Values(after[10], Datum_Value_Enum.Last_Value)));
+                Assert.Equal(new[] { (int)limit, (int)direction }, Differences(before10, Values(after[10], Datum_Value_Enum.Last_Value)));
                 Assert.Equal(new[] { (int)limit }, Differences(before12, Values(after[12], Datum_Value_Enum.Last_Value)));
                 Assert.Equal("0", after[10].NVM_Datum_Array[direction].ToString());
                 Assert.Equal("20", after[12].NVM_Datum_Array[limit].ToString());

@@ -35,8 +35,11 @@ public class FirmwareTests
         string box = null;
         bool chosen = false, ok = false;
         System.Windows.Forms.Timer user = new System.Windows.Forms.Timer { Interval = 100 };
+        DateTime give_up = DateTime.Now.AddSeconds(20);
         user.Tick += (sender, e) =>
         {
+            if (DateTime.Now > give_up)
+                loader.DialogResult = DialogResult.Abort;
             foreach (Form form in Application.OpenForms.Cast<Form>().ToList())
             {
                 Button button = All(form).OfType<Button>().FirstOrDefault(b => b.Text == "Open" || b.Text == "OK" || b.Text == "&Ok");
@@ -78,11 +81,11 @@ public class FirmwareTests
             Assert.True(com.OpenComPort(pc_port, ref error), error);
             COM_485_Class com_485 = new COM_485_Class(com);
             com_485.Start();
-            // A first exchange warms Mono up: the reset's answer must come within 10 ms.
+            // The status poll of an open valve window; its first answer warms Mono up: the reset's answer must come within 10 ms.
             ManualResetEvent warm = new ManualResetEvent(false);
-            TX_Sched_Item_Send_Once_Class command = new TX_Sched_Item_Send_Once_Class(new SV_Command_Message(ID_types_e.Sensor_1, Protocol_Option_Bits_e.None, cmnd_type_e.EXIT_MODE));
-            command.Finished += (item, reason) => warm.Set();
-            com_485.TX_Scheduler.Schedule_Item(command);
+            TX_Sched_Item_Send_Continuous_Class poll = new TX_Sched_Item_Send_Continuous_Class(new SV_Empty_Protocol_Message(ID_types_e.Sensor_1, (Protocol_Option_Bits_e)4));
+            poll.Rx += (item, answer) => warm.Set();
+            com_485.TX_Scheduler.Schedule_Item(poll);
             warm.WaitOne(10000);
             bool ignored = false;
             Watched_Loader loader = new Watched_Loader("/tmp", () => ignored = true);
