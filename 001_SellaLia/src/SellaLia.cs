@@ -42,7 +42,7 @@ namespace SellaLia
             set
             {
                 if (info != null)
-                    *((UInt16*)info) = (UInt16)((value & 3) | ((*((UInt16*)info)) & 0xFFFC));
+                    ((byte*)info)[1] = (byte)value;
             }
         }
         public unsafe bool All_tests_passed

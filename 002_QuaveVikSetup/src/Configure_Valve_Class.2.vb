@@ -132,6 +132,8 @@ Partial Public Class Configure_Valve_Class
         Standard_RH.Revert()
         Lowered_Height_Rel.Revert()
         Raised_Height_Rel.Revert()
+        Lowered_Height_Abs.Revert()
+        Raised_Height_Abs.Revert()
     End Sub
 
     Protected Sub Display_Settings()
@@ -260,6 +262,8 @@ Partial Public Class Configure_Valve_Class
                                 End If
                             Else
                                 Me.Hide()
+                                ' Done with this close, so a later one (the app's exit) acts again.
+                                Close_Flags.Reason = Close_Reason_Enum.None
                             End If
                         Case Progress_Enum.Cancelled
                             ' The close is abandoned, so the reason is cleared and listeners are

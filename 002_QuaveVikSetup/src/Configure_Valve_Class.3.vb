@@ -252,8 +252,8 @@ Partial Public Class Configure_Valve_Class
         Return True
     End Function
     Protected Function Any_field_Changed() As Boolean
-        ' True as soon as any writable datum has an unstored edit.
-        For Each itm As Datum_Convert_Interface In WritableData
+        ' True as soon as any writable datum or absolute height has an unstored edit.
+        For Each itm As Datum_Convert_Interface In WritableData.Concat(All_Ride_Heights_Abs)
             If itm.DidChange Then Return True
         Next
         Return False
@@ -293,8 +293,9 @@ Partial Public Class Configure_Valve_Class
     Private Sub Heights_Operation_Invoke(ByVal datum As Datum_Convert_Interface, ByVal op As Operation_Enum) Handles Standard_RH.Operation, Raised_Height_Rel.Operation, Lowered_Height_Rel.Operation, Raised_Height_Abs.Operation, Lowered_Height_Abs.Operation
         If IsNothing(Heights_Op_Invoke) = False Then
             ' Setting one height raises Operation on its partner (absolute and relative), so wait
-            ' for the previously queued GUI update to finish before recomputing values here.
-            If Heights_Op_Invoke.IsCompleted = False Then    'prevent reentrace: Heights interact (pairwise) when setting them, due to the relative/absolute relationship.
+            ' for the previously queued GUI update to finish before recomputing values here. On the
+            ' UI thread the update is only queued behind: Mono's EndInvoke would wait forever there.
+            If Heights_Op_Invoke.IsCompleted = False AndAlso InvokeRequired Then    'prevent reentrace: Heights interact (pairwise) when setting them, due to the relative/absolute relationship.
                 EndInvoke(Heights_Op_Invoke)
             End If
         End If

@@ -428,6 +428,9 @@ Partial Public Class Configure_Valve_Class
   ''' </summary>
   Public Sub Set_Mode_Override()
 
+    ' A new override is to be undone again on close.
+    Close_Flags.Processed_Mode_Override = False
+
     If cab_control_mode = Cab_Control_Enum.Normal Then
 
       cab_control_mode = Cab_Control_Enum.GetCurrentMode

@@ -433,22 +433,25 @@ Partial Public Class frmQuaveVikSetupMain
             Configure_Valve(Device_ID) = Nothing
             If IsNothing(COM_Manager.COM) = False Then
                 Dim Found_Located As Boolean = False
+                Dim Removed_Row As Integer
                 ' Removal compacts the index map. Every entry after the removed one moves down one
                 ' key, then the duplicate last key is dropped. Example: {0:3, 1:5, 2:7} losing
-                ' device 5 becomes {0:3, 1:7}, which matches the list box after RemoveAt(1).
+                ' device 5 becomes {0:3, 1:7}, which matches the list box after RemoveAt(1). The map
+                ' is compacted first: RemoveAt may raise SelectedIndexChanged, which reads it.
                 For count As Integer = 0 To Listed_Device_ID.Count - 1
                     If Found_Located Then
                         Listed_Device_ID(count - 1) = Listed_Device_ID(count)
                     ElseIf Listed_Device_ID(count) = Device_ID Then
                         Found_Located = True
-                        If count = lbxDeviceListing.SelectedIndex Then
-                            tbxDeviceInfo.Clear()
-                        End If
-                        lbxDeviceListing.Items.RemoveAt(count)
+                        Removed_Row = count
                     End If
                 Next
                 If Found_Located = True Then
                     Listed_Device_ID.Remove(Listed_Device_ID.Count - 1)
+                    If Removed_Row = lbxDeviceListing.SelectedIndex Then
+                        tbxDeviceInfo.Clear()
+                    End If
+                    lbxDeviceListing.Items.RemoveAt(Removed_Row)
                 End If
 
                 Select Case Close_Flags.COM_State

@@ -217,8 +217,11 @@ Public Class MainWindowTests
         Main = Start_Main(ValveNetworkFixture.Valve_Port)
         Dim count As Integer = Listing.Items.Count
         Dim discover As Button = Find(Of Button)(Main, "btnDiscover")
+        ' With the last row selected, the rows above it are removed first.
+        Listing.SelectedIndex = count - 1
         discover.PerformClick()
         Pump_Until(Function() discover.Enabled AndAlso Listing.Items.Count = count)
+        Assert.Equal({"Sensor #1", "Sensor #2"}, Listing.Items.Cast(Of Object)().Select(Function(row) row.ToString()))
         Using answerer As New Dialog_Answerer(Sub(dlg) Click(dlg, "Open"))
             Menu(Main, "tsmiOpenCOMPort").PerformClick()
             Pump_Until(Function() answerer.Captions.Count > 0 AndAlso discover.Enabled AndAlso Listing.Items.Count = count)

@@ -190,7 +190,7 @@ Public Class ValveWindowTests
 
     <Fact>
     Public Sub Cab_control_override_moves_to_a_preset_and_the_undo_dialog_returns_to_normal()
-        ' twice: the window shows its undo dialog again the second time
+        ' twice: the window shows its undo dialog again the second time, there on closing
         For Each preset As Tuple(Of String, String) In {Tuple.Create("rbMoveToRaised", "10.0"), Tuple.Create("rbMoveToLowered", "-3.0")}
             Find(Of RadioButton)(Valve, "rbCabControlOverride").Checked = True
             Pump_Until(Function() Valve.Is_RS485_Mode_Ovrd_Set() AndAlso Find(Of GroupBox)(Valve, "gbMoveToPreset").Enabled)
@@ -199,7 +199,8 @@ Public Class ValveWindowTests
             Assert.Equal(Color.Green, Find(Of TextBox)(Valve, "tbxModeOvrdDatalink").BackColor)
 
             Using answerer As New Dialog_Answerer(Sub(dlg) Click(dlg, "Ok"))
-                Find(Of RadioButton)(Valve, "rbCabControlNormal").Checked = True
+                If preset.Item1 = "rbMoveToRaised" Then Find(Of RadioButton)(Valve, "rbCabControlNormal").Checked = True Else Valve.Close()
+                Pump_Until(Function() answerer.Captions.Count > 0)
                 Assert.Equal({"Warning: Releasing mode override"}, answerer.Captions)
             End Using
             Assert.False(Valve.Is_RS485_Mode_Ovrd_Set())
@@ -226,13 +227,20 @@ Public Class ValveWindowTests
 
     <Fact>
     Public Sub Closing_with_unsaved_changes_asks_to_discard_them()
-        Type_Into("tbxStandardRideHeight", "3.0")
-        Using answerer As New Dialog_Answerer(Sub(dlg) Click(dlg, "Yes"))
-            Valve.Close()
-            Pump_Until(Function() Valve.Visible = False)
-            Assert.Equal({"Discarding Changes"}, answerer.Captions)
-        End Using
-        Assert.Equal("2.0", Text_Of("tbxStandardRideHeight"))
+        ' a raised height alone, then the standard and the lowered height
+        For Each edits As String()() In {({({"Raised", "9.0"})}), ({({"StandardRide", "3.0"}), ({"Lowered", "-4.0"})})}
+            For Each edit As String() In edits
+                Type_Into("tbx" & edit(0) & "Height", edit(1))
+            Next
+            Using answerer As New Dialog_Answerer(Sub(dlg) Click(dlg, "Yes"))
+                Valve.Close()
+                Pump_Until(Function() Valve.Visible = False)
+                Assert.Equal({"Discarding Changes"}, answerer.Captions)
+            End Using
+            Assert.Equal({"2.0", "10.0", "-3.0"}, {Text_Of("tbxStandardRideHeight"), Text_Of("tbxRaisedHeight"), Text_Of("tbxLoweredHeight")})
+            Pump_Until(Function() Not (Find(Of Button)(Valve, "btnStoreRaisedHeight").Enabled OrElse Find(Of Button)(Valve, "btnStoreLoweredHeight").Enabled), 2)
+            Valve.Show()
+        Next
         Assert.Equal("2.0", Stored("Ride Height"))
     End Sub
 End Class

@@ -117,6 +117,8 @@ public class StatusTests
         Assert.Equal(5, info.Last_test_failed);
         Assert.False(info.All_tests_passed);
         Assert.Equal(2, info.TestSuiteNo_Complete);
+        info.Last_test_failed = 7;
+        Assert.Equal(0x0702, info.value);
         info.value = 0x0000;
         Assert.Equal(-1, info.Last_test_failed);
         Assert.True(info.All_tests_passed);
