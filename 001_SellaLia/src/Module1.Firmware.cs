@@ -6,7 +6,7 @@ namespace SellaLia
         // The name of the valve's controller in the ds30Loader device list.
         public static string amk()
         {
-            return "dsPIC30F4012";
+            return "QuaveVik valve controller";
         }
     }
 

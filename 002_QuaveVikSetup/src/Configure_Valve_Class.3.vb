@@ -89,15 +89,6 @@ Partial Public Class Configure_Valve_Class
         ' If Modified stayed True, the next KeyUp would parse the text again through FromString.
         tbx.Modified = False    'Flag to process modified text - set false to prevent recursion
     End Sub
-    Protected Sub Process_Height_Text(ByVal Height_Datum As SWord_F_Datum, ByVal tbx As TextBox, ByVal btn As Button)
-        ' Text that is not a number leaves the datum as it was and only sets its error message.
-        If Height_Datum.FromString(tbx.Text) Then
-            Process_Height_TextModified(Height_Datum, tbx, btn)
-        Else
-            validate_tbx(tbx, False, Height_Datum.Last_Error_Message)
-            btn.Enabled = False
-        End If
-    End Sub
     Protected Function Height_Delta_Acceptable(ByVal Height_Setting As SWord_F_Datum) As Boolean
         Const threshold As Double = 2.0
         Dim delta As Double
@@ -191,18 +182,17 @@ Partial Public Class Configure_Valve_Class
                     'If txt modified, Then attempt to process
                     Case sender Is tbxStandardRideHeight
                         ' Only edited text is parsed. FromString raises Next_Changed, which
-                        ' updates validation and the store button; text that is not a number
-                        ' raises nothing, so Process_Height_Text shows that error itself.
+                        ' updates validation and the store button.
                         If tbxStandardRideHeight.Modified Then
-                            Process_Height_Text(Standard_RH, tbxStandardRideHeight, btnStoreStandardRideHeight)
+                            Standard_RH.FromString(tbxStandardRideHeight.Text)
                         End If
                     Case sender Is tbxRaisedHeight
                         If tbxRaisedHeight.Modified Then
-                            Process_Height_Text(Raised_Height_Abs, tbxRaisedHeight, btnStoreRaisedHeight)
+                            Raised_Height_Abs.FromString(tbxRaisedHeight.Text)
                         End If
                     Case sender Is tbxLoweredHeight
                         If tbxLoweredHeight.Modified Then
-                            Process_Height_Text(Lowered_Height_Abs, tbxLoweredHeight, btnStoreLoweredHeight)
+                            Lowered_Height_Abs.FromString(tbxLoweredHeight.Text)
                         End If
                 End Select
         End Select

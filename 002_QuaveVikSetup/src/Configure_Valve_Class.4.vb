@@ -831,9 +831,6 @@ Mode_Override_Exit:
 
     Dim sel_pos As System_Status_e
 
-    ' The button being unchecked raises CheckedChanged too: only the checked one commands its preset.
-    If Not CType(sender, RadioButton).Checked Then Exit Sub
-
     If sender Is rbMoveToStandard Then
       sel_pos = System_Status_e.Dead_Standard
     ElseIf sender Is rbMoveToRaised Then

@@ -161,14 +161,6 @@ namespace ValveNetwork
                 answer.ToPacket<byte>((byte)(found ? 1 : 0), 2);
                 answer.Data_Count = 3;
             }
-            else if (request.Data_Type == Data_Type_Enum.Special_Locations && request.Spec_Data_ID == Spec_Data_ID_e.Input_Values)
-            {
-                answer = new SV_Data_Response_Message(ID_types_e.Diagnostic_Computer, Protocol_Option_Bits_e.None);
-                answer.ToPacket<ushort>(Control_Flags, 0);
-                answer.ToPacket<short>(Lever_Angle(), 2);
-                answer.ToPacket<ushort>(Valve_Voltage, 4);
-                answer.Data_Count = 6;
-            }
             else if (request.Data_Type == Data_Type_Enum.NVM && request.Data_Count <= 32 && request.Address + request.Data_Count <= Image.Length)
             {
                 if (write)

@@ -18,7 +18,7 @@ namespace ds30Loader
     {
         private static Dictionary<string, clsds30Device> devices = new Dictionary<string, clsds30Device>
         {
-            { "dsPIC30F4012", new clsds30Device(0x0410) }
+            { "QuaveVik valve controller", new clsds30Device(0x0410) }
         };
 
         // null when the name is not in the list.

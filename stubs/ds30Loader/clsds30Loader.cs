@@ -5,7 +5,7 @@
 //  1. Find the bootloader: the loader empties the port, then sends HELLO (0xC1) every 100 ms, for
 //     at most 10 s, until it reads 0xC2 followed by the 2-byte device ID (bytes before 0xC2 are
 //     skipped, the ID must come within 100 ms). The ID must be the device's (0x0410 for
-//     "dsPIC30F4012", clsds30DeviceDb) or the load fails.
+//     "QuaveVik valve controller", clsds30DeviceDb) or the load fails.
 //  2. Write the flash (when settings.writeFlash): the image goes in address order, in blocks of at
 //     most 64 bytes at consecutive addresses. Block frame: 0xB1, address (4 bytes), length (1 byte,
 //     1..64), data (length bytes), checksum (1 byte: makes the sum of every byte of the frame, 0xB1

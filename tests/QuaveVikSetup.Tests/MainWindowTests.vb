@@ -3,22 +3,24 @@
 Imports System.IO
 
 ''' <summary>
-''' Starts the valve stand-in (valves 10 and 11) as stubs/start-valves.sh does, on ports of its own so
-''' other test runs may use the stand-in at the same time, and a port nothing answers on.
+''' The valve stand-in (stubs/ValveNetwork) on a linked pty pair made by socat, as stubs/start-valves.sh
+''' starts it, under fresh names so other test runs may do the same at once. Port, the program's side,
+''' is a /dev/ttyUSB name, which the port dialog lists; without arguments nothing answers on it.
+''' Dispose ends both and removes the links.
 ''' </summary>
-Public Class ValveNetworkFixture
+Public Class Valve_Stand_In
     Implements IDisposable
 
-    Public Const Valve_Port As String = "/dev/ttyUSB92"
-    Public Const Silent_Port As String = "/dev/ttyUSB93"
+    Public ReadOnly Port As String = "/dev/ttyUSB_" & Guid.NewGuid().ToString("N")
+    Private ReadOnly Valve_Side As String = Path.Combine(Path.GetTempPath(), "ttyQV_" & Guid.NewGuid().ToString("N"))
     Private ReadOnly Started As New List(Of Process)
 
-    Public Sub New()
-        Start("socat", "pty,raw,echo=0,link=" & Silent_Port & " pty,raw,echo=0,link=/tmp/ttyQV_vb_silent")
-        Start("socat", "pty,raw,echo=0,link=" & Valve_Port & " pty,raw,echo=0,link=/tmp/ttyQV_vb_valves")
-        Pump_Until(Function() File.Exists(Valve_Port) AndAlso File.Exists("/tmp/ttyQV_vb_valves") AndAlso File.Exists(Silent_Port))
+    Public Sub New(Optional ByVal arguments As String = Nothing)
+        Start("socat", "pty,raw,echo=0,link=" & Port & " pty,raw,echo=0,link=" & Valve_Side)
+        Pump_Until(Function() File.Exists(Port) AndAlso File.Exists(Valve_Side))
+        If IsNothing(arguments) Then Exit Sub
         Dim ready As New Threading.ManualResetEvent(False)
-        Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ValveNetwork.exe") & " /tmp/ttyQV_vb_valves", Sub(sender, e) If e.Data IsNot Nothing AndAlso e.Data.EndsWith("ready") Then ready.Set())
+        Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ValveNetwork.exe") & " " & Valve_Side & " " & arguments, Sub(sender, e) If e.Data IsNot Nothing AndAlso e.Data.EndsWith("ready") Then ready.Set())
         Assert.True(ready.WaitOne(20000), "The valve stand-in did not start")
     End Sub
 
@@ -32,9 +34,36 @@ Public Class ValveNetworkFixture
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
+        ' socat, and the stand-in after it, may be ending already: the program closing its side ends them.
         For Each started_process As Process In Started
-            If started_process.HasExited = False Then started_process.Kill()
+            Try
+                started_process.Kill()
+            Catch
+            End Try
+            started_process.WaitForExit()
         Next
+        File.Delete(Port)
+        File.Delete(Valve_Side)
+    End Sub
+End Class
+
+''' <summary>
+''' The stand-in with valves 10 and 11 for the main window's tests, and a port nothing answers on.
+''' </summary>
+Public Class ValveNetworkFixture
+    Implements IDisposable
+
+    Private ReadOnly Valves As New Valve_Stand_In(""), Silent As New Valve_Stand_In()
+    Public Shared Valve_Port, Silent_Port As String
+
+    Public Sub New()
+        Valve_Port = Valves.Port
+        Silent_Port = Silent.Port
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Valves.Dispose()
+        Silent.Dispose()
     End Sub
 End Class
 

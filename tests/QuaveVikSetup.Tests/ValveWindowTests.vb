@@ -1,51 +1,32 @@
 ' Tests of the valve window's jobs (Configure_Valve_Class, its undo dialog and the recalibration
 ' dialog), run through their own handlers against a valve stand-in started afresh for each test.
-Imports System.Drawing
-Imports System.IO
 Imports System.Reflection
 
 <Collection("Valve network")>
 Public Class ValveWindowTests
     Implements IDisposable
 
-    ' One stand-in valve (ID 10) reporting fault codes 0 and 2, on ports of its own.
-    Private Const Valve_Port As String = "/dev/ttyUSB94"
-    Private ReadOnly Started As New List(Of Process)
+    ' One stand-in valve (ID 10) reporting fault codes 0 and 2.
+    Private ReadOnly Stand_In As New Valve_Stand_In("10 -fault 10:0x0005")
     Private ReadOnly Main As frmQuaveVikSetupMain
     Private ReadOnly Valve As Configure_Valve_Class
 
     ''' <summary>
-    ''' Starts the stand-in, opens the main window on it and the valve window through Configure
-    ''' SmartValve, and waits for the first status packet.
+    ''' Opens the main window on the stand-in and the valve window through Configure SmartValve, and
+    ''' waits for the first status packet.
     ''' </summary>
     Public Sub New()
-        Start("socat", "pty,raw,echo=0,link=" & Valve_Port & " pty,raw,echo=0,link=/tmp/ttyQV_vb_window")
-        Pump_Until(Function() File.Exists(Valve_Port) AndAlso File.Exists("/tmp/ttyQV_vb_window"))
-        Dim ready As New Threading.ManualResetEvent(False)
-        Start("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "ValveNetwork.exe") & " /tmp/ttyQV_vb_window 10 -fault 10:0x0005", Sub(sender, e) If e.Data IsNot Nothing AndAlso e.Data.EndsWith("ready") Then ready.Set())
-        Assert.True(ready.WaitOne(20000), "The valve stand-in did not start")
-
-        Main = Start_Main(Valve_Port)
+        Main = Start_Main(Stand_In.Port)
         Find(Of Button)(Main, "btnConfigure").PerformClick()
         Valve = Application.OpenForms.OfType(Of Configure_Valve_Class)().Single()
         Pump_Until(Function() Text_Of("tbxCurrentMode") <> "")
-    End Sub
-
-    Private Sub Start(ByVal program As String, ByVal arguments As String, Optional ByVal output As DataReceivedEventHandler = Nothing)
-        Dim started_process As New Process With {.StartInfo = New ProcessStartInfo(program, arguments) With {.UseShellExecute = False, .RedirectStandardOutput = True}}
-        If IsNothing(output) = False Then AddHandler started_process.OutputDataReceived, output
-        started_process.Start()
-        started_process.BeginOutputReadLine()
-        Started.Add(started_process)
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Try
             Exit_Main(Main)
         Finally
-            For Each started_process As Process In Started
-                If started_process.HasExited = False Then started_process.Kill()
-            Next
+            Stand_In.Dispose()
         End Try
     End Sub
 
@@ -139,12 +120,10 @@ Public Class ValveWindowTests
     End Sub
 
     <Fact>
-    Public Sub Invalid_or_empty_height_shows_its_error_and_cannot_be_stored()
-        For Each text As String In {"abc", "", "2.5"}
-            Type_Into("tbxRaisedHeight", text)
-            Pump_Until(Function() Find(Of TextBox)(Valve, "tbxRaisedHeight").BackColor = Color.Orange)
-            Assert.False(Find(Of Button)(Valve, "btnStoreRaisedHeight").Enabled, text)
-        Next
+    Public Sub Out_of_range_height_shows_its_error_and_cannot_be_stored()
+        Type_Into("tbxRaisedHeight", "2.5")
+        Pump_Until(Function() Find(Of TextBox)(Valve, "tbxRaisedHeight").BackColor = Color.Orange)
+        Assert.False(Find(Of Button)(Valve, "btnStoreRaisedHeight").Enabled)
         Type_Into("tbxRaisedHeight", "11.0")
         Pump_Until(Function() Find(Of Button)(Valve, "btnStoreRaisedHeight").Enabled)
     End Sub

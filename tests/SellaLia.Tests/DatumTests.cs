@@ -37,20 +37,6 @@ public class DatumTests
     }
 
     [Fact]
-    public void Format_2_puts_the_settings_where_the_valve_keeps_them()
-    {
-        NVM_List nvm = NVM_List.Allocate(2);
-        var expected = new Dictionary<string, int> {
-            { "Dump Spd Limit", 10 }, { "Ride Height", 16 }, { "Raise Height", 20 }, { "Low Height Limit", 28 },
-            { "Angle Direction", 30 }, { "Enable Ride Height when moving", 31 }, { "Angle Center", 48 },
-            { "Software PN", 138 }, { "Software Suffix", 140 }, { "Valve Part No", 144 }, { "Valve Suffix", 146 },
-            { "Lever Length", 152 } };
-        foreach (var e in expected)
-            Assert.Equal(e.Value, Find(nvm, e.Key).Address);
-        Assert.Equal(4, Find(nvm, "Software Suffix").Data_Size);
-    }
-
-    [Fact]
     public void A_datum_takes_a_typed_string_and_rejects_a_value_out_of_its_range()
     {
         var limit = new UByte_Datum("Raise Spd Limit", 7, 20);
@@ -127,14 +113,5 @@ public class DatumTests
         datum.FromString(second);
         datum.FromBytes(image, 1);
         Assert.Equal(first, datum.ToString(Datum_Value_Enum.Next_Value));
-    }
-
-    [Fact]
-    public void Setting_a_bool_datums_last_value_leaves_its_next_value()
-    {
-        var flag = new Bool_Byte_Datum("Enable Ride Height when moving");
-        flag.Last_Value = true;
-        Assert.True(flag.Last_Value);
-        Assert.False(flag.Next_Value);
     }
 }

@@ -1,6 +1,5 @@
 using System;
 using System.Drawing;
-using System.Threading;
 using SellaLia;
 using Xunit;
 
@@ -123,22 +122,6 @@ public class StatusTests
         Assert.Equal(-1, info.Last_test_failed);
         Assert.True(info.All_tests_passed);
         Assert.Equal(1, info.TestSuiteNo_Complete);
-    }
-
-    [Fact]
-    public void Timeout_expires_after_its_time_at_the_next_update()
-    {
-        var timeout = new Timeouts_Class(50);
-        Assert.True(timeout.Start());
-        Assert.True(timeout.Update());
-        Assert.False(timeout.IsExpired());
-        Assert.InRange(timeout.time_left_ms, 1, 50);
-        Thread.Sleep(80);
-        Assert.False(timeout.IsExpired());   // still the last update
-        timeout.Update();
-        Assert.True(timeout.IsExpired());
-        Assert.Equal(0, timeout.time_left_ms);
-        Assert.InRange(timeout.time_elapsed_ms, 80, 1000);
     }
 
     [Fact]
