@@ -42,7 +42,7 @@ namespace SellaLia
             set
             {
                 if (info != null)
-                    ((byte*)info)[1] = (byte)value;
+                    ((byte*)info)[1] = (byte)(value == -1 ? 0 : value == 0 ? 255 : value);
             }
         }
         public unsafe bool All_tests_passed

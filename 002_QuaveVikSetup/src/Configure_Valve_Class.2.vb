@@ -236,7 +236,12 @@ Partial Public Class Configure_Valve_Class
         End If
     End Sub
 
-    Protected Close_del As MethodInvoker = AddressOf Close
+    ' Mono drops a close on a form that a modal dialog, such as the firmware loader, has disabled,
+    ' so the form is enabled first.
+    Protected Close_del As MethodInvoker = Sub()
+                                               Enabled = True
+                                               Close()
+                                           End Sub
 
     Public Function Is_RS485_Mode_Ovrd_Set() As Boolean
         If IsNothing(Last_PP_Message) Then

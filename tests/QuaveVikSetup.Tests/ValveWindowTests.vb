@@ -205,6 +205,22 @@ Public Class ValveWindowTests
     End Sub
 
     <Fact>
+    Public Sub Load_Firmware_closes_the_window_and_Configure_opens_one_that_polls()
+        Dim hex As String = IO.Path.GetTempFileName()
+        IO.File.WriteAllText(hex, ":0200100055AAEF" & vbLf & ":00000001FF" & vbLf)
+        Using answerer As New Dialog_Answerer(Sub(dlg) If dlg.Text = "Open Firmware file" Then Choose_File(dlg, hex) Else If All_Controls(dlg).Any(Function(c) c.Text = "&Ok") Then Click(dlg, "Ok"))
+            Menu(Main, "tsmiLoadFirmware").PerformClick()
+        End Using
+        IO.File.Delete(hex)
+        Assert.True(Valve.IsDisposed)
+        Dim discover As Button = Find(Of Button)(Main, "btnDiscover")
+        discover.PerformClick()
+        Pump_Until(Function() discover.Enabled AndAlso Find(Of ListBox)(Main, "lbxDeviceListing").Items.Count = 1)
+        Find(Of Button)(Main, "btnConfigure").PerformClick()
+        Pump_Until(Function() Find(Of Control)(Application.OpenForms.OfType(Of Configure_Valve_Class)().Single(), "tbxCurrentMode").Text <> "")
+    End Sub
+
+    <Fact>
     Public Sub Closing_with_unsaved_changes_asks_to_discard_them()
         ' a raised height alone, then the standard and the lowered height
         For Each edits As String()() In {({({"Raised", "9.0"})}), ({({"StandardRide", "3.0"}), ({"Lowered", "-4.0"})})}

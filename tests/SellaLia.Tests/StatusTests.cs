@@ -118,6 +118,10 @@ public class StatusTests
         Assert.Equal(2, info.TestSuiteNo_Complete);
         info.Last_test_failed = 7;
         Assert.Equal(0x0702, info.value);
+        info.Last_test_failed = 0;
+        Assert.Equal(0, info.Last_test_failed);
+        info.Last_test_failed = -1;
+        Assert.Equal(-1, info.Last_test_failed);
         info.value = 0x0000;
         Assert.Equal(-1, info.Last_test_failed);
         Assert.True(info.All_tests_passed);
