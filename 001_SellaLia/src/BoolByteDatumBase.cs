@@ -18,12 +18,10 @@ namespace SellaLia
             [param: MarshalAs(UnmanagedType.U1)]
             set 
             {
-                if (((The_Next_Value != (byte)0x00) != value) || (NextValid == (bool)false))
-                {
-                    The_Next_Value = ((value == true) ? ((byte)(0x01)) : ((byte)(0x00)));
-                    this.NextValid = (bool)true;
+                The_Last_Value = ((value == true) ? ((byte)(0x01)) : ((byte)(0x00)));
+                this.LastValid = (bool)true;
+                if ((The_Next_Value != (byte)0x00) != value)
                     this.raise_Next_Changed(this);
-                }
             }
         }
         public virtual bool Next_Value

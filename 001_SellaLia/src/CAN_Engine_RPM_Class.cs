@@ -60,7 +60,7 @@ namespace SellaLia
             }
             else
             {
-                return false;
+                return (object)A == (object)B;
             }
         }
 
@@ -88,6 +88,7 @@ namespace SellaLia
             if (disposing)
             {
                 Marshal.FreeHGlobal(new IntPtr(Engine_RPM));
+                Engine_RPM = null;
             }
         }
 

@@ -57,6 +57,7 @@ namespace SellaLia{
             if (disposing) {
                 if( IsRunning ){
                     COM.Break_Reason = Break_Reason_Enum.Shutdown;
+                    Resume_Waithandle.Set();        // a suspended thread resumes and sees the shutdown
                     Is_Completed.WaitOne();         // wait for COM thread to terminate.
                 }
                 TX_Scheduler = null;

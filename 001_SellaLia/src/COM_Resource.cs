@@ -155,7 +155,9 @@ namespace SellaLia {
 		{
 			CloseComPort();
 			_ds30Loader_.Common.delete((void*)PC_Rx_OnTime_Stat, 72u);
+			PC_Rx_OnTime_Stat = null;
 			_ds30Loader_.Common.delete((void*)default_timeouts, 20u);
+			default_timeouts = null;
 		}
 		public unsafe bool CloseComPort()
 		{

@@ -170,7 +170,7 @@ namespace SellaLia
 
       if (columns.GetLength(0) >= 3)
       {
-        if (columns[2].ToLower() == "y")
+        if (columns[2].Trim().ToLower() == "y")
         {
           process_name_value(columns[0].Trim(), columns[1].Trim());
         }

@@ -64,7 +64,7 @@ namespace SellaLia
                 }
                 else
                 {
-                    return false;
+                    return (object)A == (object)B;
                 }
             }
         }
@@ -79,6 +79,7 @@ namespace SellaLia
             if (disposing)
             {
                 Marshal.FreeHGlobal(new IntPtr(Control_Flags));
+                Control_Flags = null;
             }
         }
 

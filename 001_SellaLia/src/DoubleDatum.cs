@@ -46,7 +46,7 @@ namespace SellaLia
 
         public override void set_defaults_max_min()
         {
-            this.default_min = 2.2250738585072014e-308;
+            this.default_min = double.MinValue;
             this.default_max = double.MaxValue;
         }
 

@@ -104,7 +104,7 @@ namespace SellaLia
             }
             else
             {
-                return false;
+                return (object)A == (object)B;
             }
         }
 
@@ -134,6 +134,7 @@ namespace SellaLia
             if (disposing)
             {
                 Marshal.FreeHGlobal(new IntPtr(Fault_Codes));
+                Fault_Codes = null;
             }
         }
 

@@ -149,7 +149,7 @@ namespace SellaLia
             }
             else
             {
-                return false;
+                return (object)A == (object)B;
             }
         }
 
@@ -163,6 +163,7 @@ namespace SellaLia
             if (disposing)
             {
                 Marshal.FreeHGlobal(new IntPtr(Ht_Flags));
+                Ht_Flags = null;
             }
         }
 

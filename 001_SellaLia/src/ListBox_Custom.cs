@@ -57,7 +57,9 @@ namespace SellaLia{
         protected void OnHScroll(ScrollEventArgs e)
         {
             hscroll_position = (short) e.NewValue;
+            Monitor.Enter(Print_Lock_Object);
             updatequeue.Clear();
+            Monitor.Exit(Print_Lock_Object);
             Invalidate();
         }
 
@@ -74,6 +76,7 @@ namespace SellaLia{
 
         override protected void OnPaint(PaintEventArgs e){
             base.OnPaint(e);
+            Monitor.Enter(Print_Lock_Object); // Print_Packet changes the rows and the queue from other threads
 
             if (updatequeue.Count > 0) {
 
@@ -100,6 +103,7 @@ namespace SellaLia{
                     }
                 }
             }
+            Monitor.Exit(Print_Lock_Object);
         }
 
         override protected void OnDrawItem(DrawItemEventArgs e) {
@@ -121,12 +125,14 @@ namespace SellaLia{
 
         // Clear all of the listbox rows in one try, instead of printing a bunch of blank rows.
         public void Clear() {
+            Monitor.Enter(Print_Lock_Object);
             for (short row = 0; row < lbxLogData_Size; row++) {
                 this.LogDataBCList[row] = white_brush;
                 this.LogDataList[row] = "";
                 this.Items[row] = "";
             }
             LastRowi = 0;
+            Monitor.Exit(Print_Lock_Object);
             Invalidate();
         }
 

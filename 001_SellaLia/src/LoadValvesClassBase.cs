@@ -118,6 +118,9 @@ namespace SellaLia
       }
       MultiNVMArrobj = multiNVM_Data;
       DeviceStatus = new LoadValvesStatusEnum[14];
+      success = true;
+      sbStatus.Clear();
+      TX_Sched_Item_Loads.Clear();
       return true;
     }
 
@@ -164,6 +167,9 @@ namespace SellaLia
       }
       MultiDevArrobj = multiNVM_Data;
       DeviceStatus = new LoadValvesStatusEnum[14];
+      success = true;
+      sbStatus.Clear();
+      TX_Sched_Item_Loads.Clear();
       return true;
     }
   }
@@ -410,8 +416,15 @@ namespace SellaLia
           COM_485.TX_Scheduler.Schedule_Item(TxItem);
         }
       }
-
-      return true;
+      if (TX_Sched_Item_Loads.Count > 0)
+      {
+        return true;
+      }
+      else
+      {
+        Errortext = "Nothing to do.";
+        return false;
+      }
     }
    
   }

@@ -195,7 +195,9 @@ namespace SellaLia
             for (ushort i = 0; i <= this.NVM_Datum_Array.GetUpperBound(0); ++i)
                 Clone_Array[i] = (Datum_Convert_Interface)this.NVM_Datum_Array[i].Clone();
 
-            return new NVM_List_v2(Clone_Array);
+            NVM_List_v2 clone = new NVM_List_v2(Clone_Array);
+            clone.The_Format_Datum = (UWord_Datum)this.The_Format_Datum.Clone();
+            return clone;
 
         }
 

@@ -238,7 +238,7 @@ namespace SellaLia
                     else
                         ireject((byte)received);
                 }
-                if ((int)available_byte_count == 0 || (int)byte_count_req > (int)available_byte_count || receiverState == Receiver_State_Enum.Done)
+                if ((int)available_byte_count == 0 || receiverState == Receiver_State_Enum.Done)
                     break;
             }
             return (BuildPacket_Enum)result;

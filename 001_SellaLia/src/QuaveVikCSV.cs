@@ -103,7 +103,7 @@ namespace SellaLia
                 {
                     byte section_index = (byte)(i + 1);
                     int vIndex = section_index * 2;
-                    string write_string = columns[vIndex].ToLower();
+                    string write_string = columns[vIndex].Trim().ToLower();
                     if (write_string == "y")
                     {
                         byte device_ID = theMap_device_ID_to_section[i];
@@ -398,6 +398,7 @@ namespace SellaLia
                     theLP = new singlevWritecCSV_LP(NVM);
                     break;
                 default:
+                    this.reader.Close();
                     return false;
 
             }
@@ -473,7 +474,10 @@ namespace SellaLia
 
 			//allow some devices in multiNVM_data to be null.
 			if (!DumpRoutines.check_array_bounds(multiNVM_Data, ref subarray_length, map_device_ID_to_section, ref Errortext))
+			{
+				this.reader.Close();
 				return false;
+			}
 
             if (this.theCSVformat == CSVformatEnum.multi_write_column)
             {
@@ -491,7 +495,7 @@ namespace SellaLia
                 }
                 catch (System.Exception theException)
                 {
-                    theLP.sbError.AppendFormat("\tException occurred processing file \"{0}\" Line #{1}: {2}\n", this.filepath, this.line_number, theException.ToString());
+                    theLP.sbError.AppendFormat("\tException occurred processing file \"{0}\" Line #{1}: {2}\n", this.filepath, theLP.LineNumber, theException.ToString());
                     theLP.parseOk = false;
                 }
                 this.reader.Close();
@@ -509,7 +513,10 @@ namespace SellaLia
                 return false;
             }
             else
+            {
+                this.reader.Close();
                 return false;
+            }
 
         }
 
@@ -728,7 +735,7 @@ namespace SellaLia
         protected virtual void write_header_section (byte device_id)
         {
             System.Text.StringBuilder sb = new System.Text.StringBuilder();
-            sb.AppendFormat(",ID {0}", device_id);
+            sb.AppendFormat(",ID {0},Write", device_id);
             writer.Write(sb.ToString());
         }
 

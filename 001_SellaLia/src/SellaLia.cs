@@ -222,7 +222,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return (A.Susp_Mode == B.Susp_Mode);
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(Susp_Mode_Class A, Susp_Mode_Class B)
@@ -280,7 +280,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return (A.Tag_Mode == B.Tag_Mode);
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(Tag_Mode_Class A, Tag_Mode_Class B)
@@ -435,7 +435,7 @@ namespace SellaLia
                 return ((((byte)(*((UInt16*)mtr_flt_reg) >> 11)) & 1) != 0);
             }
         }
-        public unsafe Motor_Fault_Reg_Class(byte _The_Value)
+        public unsafe Motor_Fault_Reg_Class(UInt16 _The_Value)
         {
             mtr_flt_reg = (mtr_flt_reg_Struct*)Module1.@new(2);
             *((UInt16*)mtr_flt_reg) = _The_Value;
@@ -443,6 +443,7 @@ namespace SellaLia
         unsafe private void delete_mtr_flt_reg()
         {
             Module1.delete(mtr_flt_reg);
+            mtr_flt_reg = null;
         }
         public override string ToString()
         {
@@ -531,7 +532,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return (*((UInt16*)A.mtr_flt_reg) == *((UInt16*)B.mtr_flt_reg));
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(Motor_Fault_Reg_Class A, Motor_Fault_Reg_Class B)
@@ -542,7 +543,7 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
-                Module1.delete(mtr_flt_reg);
+                delete_mtr_flt_reg();
         }
 
         public void Dispose()
@@ -686,7 +687,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return ((*(byte*)A.Motor_Status) == (*(byte*)B.Motor_Status));
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(Motor_Status_Class A, Motor_Status_Class B)
@@ -697,7 +698,10 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
+            {
                 Module1.delete(Motor_Status);
+                Motor_Status = null;
+            }
         }
 
         public void Dispose()
@@ -751,7 +755,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return ((*(byte*)A.System_Status) == (*(byte*)B.System_Status));
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(System_Status_Class A, System_Status_Class B)
@@ -777,7 +781,10 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
+            {
                 Module1.delete(System_Status);
+                System_Status = null;
+            }
         }
 
         public void Dispose()
@@ -881,7 +888,7 @@ namespace SellaLia
             if ((object)A != null && (object)B != null)
                 return ((*(byte*)A.Current_Status) == (*(byte*)B.Current_Status));
             else
-                return false;
+                return (object)A == (object)B;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static bool operator !=(Current_Status_Class A, Current_Status_Class B)
@@ -897,7 +904,10 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
+            {
                 Module1.delete(Current_Status);
+                Current_Status = null;
+            }
         }
 
         public void Dispose()

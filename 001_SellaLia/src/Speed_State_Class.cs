@@ -52,7 +52,7 @@ namespace SellaLia
                 return (A.Speed_State == B.Speed_State);
             }
             else {
-                return false; 
+                return (object)A == (object)B; 
             }
         }
 

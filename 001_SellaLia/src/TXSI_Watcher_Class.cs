@@ -124,7 +124,7 @@ namespace SellaLia
 
         public void reset()
         {
-            foreach (ISI_Finished SF in the_watch_list.Keys)
+            foreach (ISI_Finished SF in new List<ISI_Finished>(the_watch_list.Keys))
             {
                 the_watch_list[SF] = null;
             }

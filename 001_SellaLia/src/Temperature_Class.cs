@@ -33,13 +33,15 @@ namespace SellaLia
         // Define the is-equal-to operator (==).
         public static bool operator ==(Voltage_Class A, Voltage_Class B)
         {
+            if ((object)A == null || (object)B == null)
+                return (object)A == (object)B;
             return (A.Value == B.Value);
         }
 
         // Define the is-not-equal-to operator (!=).
         public static bool operator !=(Voltage_Class A, Voltage_Class B)
         {
-            return !(A.Value == B.Value);
+            return !(A == B);
         }
 
         public Voltage_Class(ushort _Value, uint width_bits, double max_voltage)
@@ -98,13 +100,15 @@ namespace SellaLia
         // Define the is-equal-to operator (==).
         public static bool operator ==(Board_Temp_Class A, Board_Temp_Class B)
         {
+            if ((object)A == null || (object)B == null)
+                return (object)A == (object)B;
             return (A.Value == B.Value);
         }
 
         // Define the is-not-equal-to operator (!=).
         public static bool operator !=(Board_Temp_Class A, Board_Temp_Class B)
         {
-            return !(A.Value == B.Value);
+            return !(A == B);
         }
 
         public Board_Temp_Class(ushort _Value, uint width_bits, double max_voltage)
@@ -167,13 +171,15 @@ namespace SellaLia
         // Define the is-equal-to operator (==).
         public static bool operator ==(Motor_Temp_Class A, Motor_Temp_Class B)
         {
+            if ((object)A == null || (object)B == null)
+                return (object)A == (object)B;
             return (A.Value == B.Value);
         }
 
         // Define the is-not-equal-to operator (!=).
         public static bool operator !=(Motor_Temp_Class A, Motor_Temp_Class B)
         {
-            return !(A.Value == B.Value);
+            return !(A == B);
         }
 
         public Motor_Temp_Class(ushort Value, uint width_bits, double max_voltage)

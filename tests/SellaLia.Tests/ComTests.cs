@@ -100,6 +100,10 @@ public unsafe class ComTests : IDisposable
         Assert.Equal(Finished_Reason_Enum.Completed, Run_To_Finish(new TX_Sched_Item_Ping_Class()));
         Assert.Equal(Valve, Assert.Single(found));
         Assert.Equal("Sensor_1,Sensor_2,Sensor_3,Sensor_4", string.Join(",", heard));
+
+        // disposing while the receive thread is suspended ends the thread
+        com_485.Suspend_COM_Receive();
+        Assert.True(Task.Run(() => com_485.Dispose()).Wait(5000), "Dispose hung");
     }
 
     [Fact]
@@ -138,6 +142,14 @@ public unsafe class ComTests : IDisposable
         Assert.Equal(14, on_time.Length);
         Assert.Equal(100.0, accepted_bytes);
 
+        // a watcher of two finished items starts over on reset
+        var two = new[] { new TX_Sched_Item_Send_Once_Class(To(Valve)), new TX_Sched_Item_Send_Once_Class(To(Valve)) };
+        TXSI_Watcher_Class watcher = new TXSI_Watcher_Class(two);
+        foreach (var item in two) com_485.TX_Scheduler.Schedule_Item(item);
+        Assert.True(SpinWait.SpinUntil(() => watcher.IsCompleted(two[0]) && watcher.IsCompleted(two[1]), 2000));
+        watcher.reset();
+        Assert.False(watcher.IsCompleted(two[0]) || watcher.IsCompleted(two[1]));
+
         // closing finishes what is still scheduled
         TX_Sched_Item_Send_Continuous_Class left = new TX_Sched_Item_Send_Continuous_Class(To(Silent));
         Finished_Reason_Enum left_reason = Finished_Reason_Enum.Completed;
@@ -150,5 +162,7 @@ public unsafe class ComTests : IDisposable
         Assert.Equal(COM_Close_Reason_Enum.Terminated, closing);
         Assert.Equal(Finished_Reason_Enum.COM_Close, left_reason);
         Assert.False(com_485.COM.ComPort_Opened());
+        com_485.COM.Dispose();
+        com_485.COM.Dispose();
     }
 }

@@ -30,6 +30,7 @@ public class DatumTests
         Assert.Equal(fields, nvm.NVM_Datum_Array.Length);
         Assert.Equal(fields, nvm.NVM_Data_Array_A_to_I.Count);
         Assert.Equal(format, nvm.Format_ID());
+        Assert.Equal(format, ((NVM_List)nvm.Clone()).Format_ID());
         Assert.Equal(128, Find(nvm, "EEPROM Format").Address);
         Assert.Equal(130, Find(nvm, "Serial Number").Address);
         Assert.Equal(132, Find(nvm, "Mfg Week/Year").Address);
@@ -49,6 +50,9 @@ public class DatumTests
         Assert.Equal("30 exceeds Max.  Range is 7 to 20", limit.Last_Error_Message);
         Assert.False(limit.FromString("abc"));
         Assert.Equal("\"abc\" is not a number.  Range is 7 to 20", limit.Last_Error_Message);
+        var flag = new Bool_Byte_Datum("Bool");
+        flag.Last_Value = true;
+        Assert.True(flag.Last_Value && flag.IsLastValid);
     }
 
     [Fact]

@@ -107,6 +107,12 @@ public class DumpTests
         Assert.Equal(new[] { (int)limit, (int)direction }, Differences(before, Values(live[3], Datum_Value_Enum.Next_Value)));
         Assert.Equal("0", live[3].NVM_Datum_Array[direction].ToString(Datum_Value_Enum.Next_Value));
         Assert.Equal("20", live[5].NVM_Datum_Array[limit].ToString(Datum_Value_Enum.Next_Value));
+
+        // the plain writer's CSV has the Write column that the reader asks for
+        string plain = TempFile(".csv");
+        var writer = new WriteMultiPlainCSV(plain, Available(3, 5));
+        Assert.True(writer.open(ref error) && writer.write(live, ref error), error);
+        Assert.True(new ReadCSV(plain).open(ref error), error);
     }
 
     static NVM_List[] Download(COM_485_Class com_485, bool[] found)
@@ -156,6 +162,13 @@ public class DumpTests
                 Assert.True(new UploadValvesClass(com_485, found, upload => uploaded.SetResult(upload.Status[10] + " " + upload.Status[12] + upload.ErrorMessage)).start(valves, writeEnabled, ref error), error);
                 Assert.True(uploaded.Task.Wait(20000), "upload not finished");
                 Assert.Equal("Succeeded Succeeded", uploaded.Task.Result);
+                // nothing marked for writing: refused at once, as no callback would come
+                var nothing = DumpRoutines.AllocMultiDevDatumArr();
+                var none = DumpRoutines.AllocDevWriteEnArr();
+                nothing[10] = valves[10].NVM_Datum_Array;
+                none[10] = new bool[nothing[10].Length];
+                Assert.False(new UploadValvesClass(com_485, Available(10), upload => { }).start(nothing, none, ref error));
+                Assert.Equal("Nothing to do.", error);
 
                 NVM_List[] after = Download(com_485, found);
                 ushort limit = 0, direction = 0;

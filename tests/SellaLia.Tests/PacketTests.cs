@@ -128,6 +128,9 @@ public unsafe class PacketTests
         Assert.Equal(4 + bad.Length, builder.noise_obj->count);
         Assert.Equal(BuildPacket_Enum.Building, builder.BuildPacket(0));
         Assert.Equal(good.Length * 100.0 / stream.Count, *builder.PC_Acc_Bytes_Stat, 6);
+        // a frame cut short after its length byte: the frame inside what was read for it is still built
+        Assert.Equal(BuildPacket_Enum.Done, Feed(builder, new byte[] { 0xF5, good[1] }.Concat(good).ToArray()));
+        Assert.IsType<SV_Keep_Alive_Message>(Received(builder));
 
         builder.setIgnore_CRC(true);
         Assert.Equal(BuildPacket_Enum.Done, Feed(builder, bad));

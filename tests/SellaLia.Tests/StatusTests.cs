@@ -15,6 +15,8 @@ public class StatusTests
             "VBB Undervoltage Set", "VBB Overvolage Flag Set", "" }, reg.ToString().Split(new[] { Environment.NewLine }, StringSplitOptions.None));
         reg.Value = 0x4000;
         Assert.True(reg.TemperatureWarning);
+        reg.Dispose();
+        reg.Dispose();
     }
 
     [Fact]
@@ -52,6 +54,10 @@ public class StatusTests
         Assert.True(faults.is_set(Faultcodes_Enum.FC_11) && faults.is_set(Faultcodes_Enum.FC_21) && faults.is_set(Faultcodes_Enum.FC_44));
         Assert.False(faults.is_set(Faultcodes_Enum.FC_12));
         Assert.Equal("b 1000 0000 0001 0001", faults.ToString());
+        // a null check compares, and a second Dispose frees nothing twice
+        Assert.True((Current_Status_Class)null == null && (Control_Flags_Class)null == null && (Fault_Codes_Class)null == null && faults != null);
+        faults.Dispose();
+        faults.Dispose();
     }
 
     [Fact]
@@ -63,6 +69,9 @@ public class StatusTests
         Assert.Equal("E  -  -  A  F  A", ht.ToString());
         Assert.Equal("E  -  -  A  F  A (149)", ht.ToString(ConvEnumStrEnum.AS_STRING | ConvEnumStrEnum.AS_VALUE));
         Assert.Equal("149", ht.ToString(ConvEnumStrEnum.AS_VALUE));
+        Assert.True((Ht_Flags_Class)null == null && ht != null);
+        ht.Dispose();
+        ht.Dispose();
     }
 
     [Fact]
@@ -79,6 +88,7 @@ public class StatusTests
         Assert.False(new Susp_Mode_Class((susp_mode_e)12).valid);
         Assert.Equal("hold (8)", new Tag_Mode_Class((tag_mode_e)8).ToString(ConvEnumStrEnum.Discription | ConvEnumStrEnum.Long));
         Assert.Equal("invalid", new Tag_Mode_Class((tag_mode_e)9).ToString());
+        Assert.True((Speed_State_Class)null == null && (Susp_Mode_Class)null == null && (Tag_Mode_Class)null == null && speed != null);
     }
 
     [Fact]
@@ -106,6 +116,7 @@ public class StatusTests
         var motor = new Motor_Temp_Class(404, 10, 5.0);
         Assert.Equal(39.0f, motor.Temperature_C, 2);                             // 120 - (404 - 304) * 3.24 / 4
         Assert.Equal(102.25f, motor.Temperature_F, 2);                           // 248 - 100 * 5.83 / 4
+        Assert.True((Voltage_Class)null == null && (Board_Temp_Class)null == null && motor != null);
     }
 
     [Fact]
