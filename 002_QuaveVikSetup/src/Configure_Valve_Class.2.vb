@@ -59,7 +59,7 @@ Partial Public Class Configure_Valve_Class
             lblEnableRet2RH_Details.Text = In_Section_TXT
             ttConfigure_Valve.SetToolTip(gbCabControl, Main_TXT)
 
-            Dim LightGray As Color = ColorTranslator.FromHtml("#111111")
+            Dim LightGray As Color = Color.LightGray
             lblEnableRet2RH_Details.ForeColor = LightGray
 
         End If

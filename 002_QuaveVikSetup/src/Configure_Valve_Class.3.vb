@@ -259,6 +259,7 @@ Partial Public Class Configure_Valve_Class
         ' below this form.
         Dlg.SetDesktopLocation(Me.DesktopLocation.X + 10, Me.DesktopLocation.Y + 10)
         Dlg.ShowDialog()
+        Dlg.Dispose()
     End Sub
     Protected Sub Heights_Next_Changed_Invoke(ByVal datum As Datum_Convert_Interface) Handles Standard_RH.Next_Changed, Raised_Height_Abs.Next_Changed, Lowered_Height_Abs.Next_Changed
         If Has_Shown Then
@@ -302,7 +303,7 @@ Partial Public Class Configure_Valve_Class
                 Raised_Height_Abs.Next_Value = Raised_Height_Rel.Last_Value + Standard_RH.Last_Value
                 Raised_Height_Abs.Commit()
             Case datum Is Lowered_Height_Abs
-                Lowered_Height_Rel.Next_Value = Lowered_Height_Abs.Next_Value - Standard_RH.Last_Value
+                Lowered_Height_Rel.Next_Value = Lowered_Height_Abs.Last_Value - Standard_RH.Last_Value
             Case datum Is Lowered_Height_Rel
                 ' This mirrors the raised case: absolute equals relative plus standard, then
                 ' commit.

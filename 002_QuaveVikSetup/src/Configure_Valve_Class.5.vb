@@ -59,8 +59,13 @@ Partial Public Class Configure_Valve_Class
         End If
 
         ' NVM_Finalize throws when a required name is missing, so the data download is only
-        ' scheduled once every name has resolved.
-        NVM_Finalize()
+        ' scheduled once every name has resolved; otherwise the status returns to 0 as above.
+        Try
+            NVM_Finalize()
+        Catch ex As ApplicationException
+            Configure_Status = 0
+            Exit Sub
+        End Try
 
         NVM_SI.Set_Array(Device_ID, NVM.NVM_Datum_Array)
         Configure_Status = 3

@@ -187,9 +187,9 @@ Public Class Undo_Mode_Ovrd_Form
                 lblCOM_reason.Text = "COM port disconnected."
         End Select
 
+        ' The reason stays on screen; its Ok button (btnOk2) closes the dialog with Cancel.
         Panel1.Visible = False
         Panel2.Visible = True
-        DialogResult = Windows.Forms.DialogResult.Cancel
 
     End Sub
 

@@ -185,6 +185,30 @@ Public Class ValveWindowTests
             Assert.False(Valve.Is_RS485_Mode_Ovrd_Set())
             Pump_Until(Function() Text_Of("tbxLeverAngle") = "2.0" AndAlso Find(Of GroupBox)(Valve, "gbMoveToPreset").Visible = False)
         Next
+
+        ' the valve falls silent (rebooting) while the undo dialog is open: the dialog shows why until its Ok is clicked
+        Valve.Show()
+        Find(Of RadioButton)(Valve, "rbCabControlOverride").Checked = True
+        Pump_Until(Function() Valve.Is_RS485_Mode_Ovrd_Set() AndAlso Find(Of GroupBox)(Valve, "gbMoveToPreset").Enabled)
+        Find(Of RadioButton)(Valve, "rbMoveToRaised").Checked = True
+        Pump_Until(Function() Text_Of("tbxLeverAngle") = "10.0")
+        Dim COM As COM_485_Class = GetType(Configure_Valve_Class).GetProperty("COM_Manager", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        Dim rebooted As Boolean = False, reason As String = Nothing
+        Using answerer As New Dialog_Answerer(Sub(dlg)
+                                                  If dlg.Text <> "Warning: Releasing mode override" Then
+                                                      Click(dlg, "OK")
+                                                  ElseIf Find(Of Panel)(dlg, "Panel2").Visible Then
+                                                      reason = Find(Of Label)(dlg, "lblCOM_reason").Text
+                                                      Find(Of Button)(dlg, "btnOk2").PerformClick()
+                                                  ElseIf Not rebooted Then
+                                                      rebooted = True
+                                                      COM.TX_Scheduler.Schedule_Item(New TX_Sched_Item_Send_Once_Class(New SV_Command_Message(CType(10, ID_types_e), Protocol_Option_Bits_e.None, cmnd_type_e.REBOOT)))
+                                                  End If
+                                              End Sub)
+            Valve.Close()
+            Pump_Until(Function() Valve.IsDisposed)
+        End Using
+        Assert.Equal("Communication timeout.", reason)
     End Sub
 
     <Fact>
