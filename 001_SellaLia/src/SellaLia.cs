@@ -648,6 +648,7 @@ namespace SellaLia
         unsafe private void delete_Motor_Status()
         {
             Module1.delete(Motor_Status);
+            Motor_Status = null;
         }
         public override string ToString()
         {
@@ -698,10 +699,7 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
-            {
-                Module1.delete(Motor_Status);
-                Motor_Status = null;
-            }
+                delete_Motor_Status();
         }
 
         public void Dispose()
@@ -748,6 +746,7 @@ namespace SellaLia
         unsafe private void delete_System_Status()
         {
             Module1.delete(System_Status);
+            System_Status = null;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static unsafe bool operator ==(System_Status_Class A, System_Status_Class B)
@@ -781,10 +780,7 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
-            {
-                Module1.delete(System_Status);
-                System_Status = null;
-            }
+                delete_System_Status();
         }
 
         public void Dispose()
@@ -881,6 +877,7 @@ namespace SellaLia
         unsafe private void delete_Current_Status()
         {
             Module1.delete(Current_Status);
+            Current_Status = null;
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public static unsafe bool operator ==(Current_Status_Class A, Current_Status_Class B)
@@ -904,10 +901,7 @@ namespace SellaLia
         protected virtual unsafe void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             if (disposing)
-            {
-                Module1.delete(Current_Status);
-                Current_Status = null;
-            }
+                delete_Current_Status();
         }
 
         public void Dispose()
