@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace SellaLia
 {
-    public abstract class BoolByteDatumBase : DatumBase5
+    public abstract class BoolByteDatumBase : DatumBase_Byte
     {
         public override byte Data_Size
         {

@@ -252,7 +252,7 @@ namespace SellaLia
 
 
         //-------------------------------------------------------------------------
-        public Object CopyAsUDWordDatum()
+        public Object CopyAsUDWord_F_Datum()
         {
             UDWord_F_Datum clone;
             if (max_min_init_status == Max_Min_Init_Enum.Delegates)
@@ -273,7 +273,7 @@ namespace SellaLia
         }
 
         //-------------------------------------------------------------------------
-        public Object CopyAsSDWordDatum()
+        public Object CopyAsSDWord_F_Datum()
         {
             SDWord_F_Datum clone;
             if (max_min_init_status == Max_Min_Init_Enum.Delegates)

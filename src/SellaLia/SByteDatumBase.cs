@@ -4,7 +4,7 @@ using System.Runtime.InteropServices;
 
 namespace SellaLia
 {
-    public abstract class SByteDatumBase : DatumBase6
+    public abstract class SByteDatumBase : DatumBase_SByte
     {
         public SByteDatumBase(String Name1, Boolean Read_Only1)
             : base(Name1, Read_Only1)

@@ -14,7 +14,7 @@ namespace SellaLia
 
         public override object Clone()
         {
-            return this.CopyAsSDWordDatum();
+            return this.CopyAsSDWord_F_Datum();
         }
     }
 }

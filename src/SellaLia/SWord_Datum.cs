@@ -6,7 +6,7 @@ namespace SellaLia
     /// <summary>
     /// Type for holding a variable that is a signed 16 bit quantity.
     /// </summary>
-    public partial class SWord_Datum : WordDatumBase2
+    public partial class SWord_Datum : SWordDatumBase
     {
         public SWord_Datum(string Name1)
             : base(Name1, false)
@@ -24,12 +24,12 @@ namespace SellaLia
         }
 
         /// <summary>
-        /// <inheritdoc cref="DatumBase4.Clone()"/>
+        /// <inheritdoc cref="DatumBase_Int16.Clone()"/>
         /// </summary>
         /// <returns></returns>
         public override object Clone()
         {
-            return CopyToWordDatum();
+            return CopyAsSWordDatum();
         }
 
     }

@@ -21,7 +21,7 @@ namespace SellaLia
 
         public override Object Clone()
         {
-            return CopyAsUDWordDatum();
+            return CopyAsUDWord_F_Datum();
         }
     }
 }

@@ -7,7 +7,7 @@ using System.Windows.Forms;
 
 namespace SellaLia
 {
-    public abstract class WordDatumBase : DatumBase3
+    public abstract class WordDatumBase : DatumBase_UInt16
     {
         protected override Boolean max_min_in_range_of()
         {

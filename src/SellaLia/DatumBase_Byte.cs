@@ -18,7 +18,7 @@ namespace SellaLia
 
     #endregion Enums
 
-    public abstract partial class DatumBase5 : Datum_Convert_Interface
+    public abstract partial class DatumBase_Byte : Datum_Convert_Interface
     {
         #region delegates
 
@@ -192,21 +192,21 @@ namespace SellaLia
 
     #region Contructors
 
-    public DatumBase5(string Name1, bool Read_Only1)
+    public DatumBase_Byte(string Name1, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
             max_min_init_status = Max_Min_Init_Enum.None;
             Initialize((System.ValueType)Module1.yy);
         }
-        public DatumBase5(string Name1, System.ValueType Address1, bool Read_Only1)
+        public DatumBase_Byte(string Name1, System.ValueType Address1, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
             max_min_init_status = Max_Min_Init_Enum.None;
             Initialize(Address1);
         }
-        public DatumBase5(string Name1, Byte min, Byte max, bool Read_Only1)
+        public DatumBase_Byte(string Name1, Byte min, Byte max, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -215,7 +215,7 @@ namespace SellaLia
             max_min_init_status = Max_Min_Init_Enum.Values;
             Initialize((System.ValueType)Module1.yy);
         }
-        public DatumBase5(string Name1, System.ValueType Address1, Byte min, Byte max, bool Read_Only1)
+        public DatumBase_Byte(string Name1, System.ValueType Address1, Byte min, Byte max, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -225,7 +225,7 @@ namespace SellaLia
             Initialize(Address1);
         }
 
-        public DatumBase5(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+        public DatumBase_Byte(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -234,7 +234,7 @@ namespace SellaLia
             max_min_init_status = Max_Min_Init_Enum.Delegates;
             Initialize((System.ValueType)Module1.yy);
         }
-        public DatumBase5(string Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
+        public DatumBase_Byte(string Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -268,7 +268,7 @@ namespace SellaLia
 
     }
 
-    public abstract partial class ByteDatumBase : DatumBase5
+    public abstract partial class ByteDatumBase : DatumBase_Byte
     {
         #region properties 
 

@@ -3,7 +3,7 @@ using System.Runtime.InteropServices;
 
 namespace SellaLia
 {
-  public abstract partial class DatumBase6 : Datum_Convert_Interface
+  public abstract partial class DatumBase_SByte : Datum_Convert_Interface
   {
     protected Boolean NextValid;
     protected Boolean LastValid;
@@ -35,7 +35,7 @@ namespace SellaLia
     //---------------------------------------------------------
     // Constructors
     //---------------------------------------------------------
-    public DatumBase6(String Name1, Boolean Read_Only1)
+    public DatumBase_SByte(String Name1, Boolean Read_Only1)
     {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
@@ -44,7 +44,7 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
-    public DatumBase6(String Name1, ValueType Address1, Boolean Read_Only1)
+    public DatumBase_SByte(String Name1, ValueType Address1, Boolean Read_Only1)
     {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
@@ -53,7 +53,7 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
-    public DatumBase6(String Name1, SByte min, SByte max, Boolean Read_Only1)
+    public DatumBase_SByte(String Name1, SByte min, SByte max, Boolean Read_Only1)
     {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
@@ -64,7 +64,7 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
-    public DatumBase6(String Name1, ValueType Address1, SByte min, SByte max, Boolean Read_Only1)
+    public DatumBase_SByte(String Name1, ValueType Address1, SByte min, SByte max, Boolean Read_Only1)
     {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
@@ -75,7 +75,7 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
-    public DatumBase6(String Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1) {
+    public DatumBase_SByte(String Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1) {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
       this.Max_Value = max;
@@ -85,7 +85,7 @@ namespace SellaLia
     }
 
     //---------------------------------------------------------
-    public DatumBase6(String Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
+    public DatumBase_SByte(String Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
     {
       The_Name = Name1;
       Read_Only_Value = Read_Only1;

@@ -8,7 +8,7 @@ namespace SellaLia
     /// <summary>
     /// Base type for holding a variable that is a signed 16 bit quantity.
     /// </summary>
-    public abstract class WordDatumBase2 : DatumBase4
+    public abstract class SWordDatumBase : DatumBase_Int16
     {
         #region Implementation
 
@@ -80,35 +80,35 @@ namespace SellaLia
 
         #endregion Virtual_Methods
 
-        public WordDatumBase2(string Name1, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, Read_Only1)
         {
         }
 
 
 
-        public WordDatumBase2(string Name1, ValueType Address1, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, ValueType Address1, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, Address1, Read_Only1)
         {
         }
 
 
-        public WordDatumBase2(string Name1, short min, short max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, short min, short max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, min, max, Read_Only1)
         {
         }
 
-        public WordDatumBase2(string Name1, ValueType Address1, short min, short max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, ValueType Address1, short min, short max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, Address1, min, max, Read_Only1)
         {
         }
 
-        public WordDatumBase2(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, min, max, Read_Only1)
         {
         }
 
-        public WordDatumBase2(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
+        public SWordDatumBase(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(UnmanagedType.U1)] bool Read_Only1)
             : base(Name1, Address1, min, max, Read_Only1)
         {
         }
@@ -311,8 +311,8 @@ namespace SellaLia
         {
             return  
                 Address == Other.Address && 
-                Last_Value == ((WordDatumBase2)Other).Last_Value &&
-                Next_Value == ((WordDatumBase2)Other).Next_Value;
+                Last_Value == ((SWordDatumBase)Other).Last_Value &&
+                Next_Value == ((SWordDatumBase)Other).Next_Value;
         }
 
         #endregion Operator members
@@ -357,7 +357,7 @@ namespace SellaLia
         /// Only intended to be used in specific cases, should call 'Clone()' normally.
         /// </summary>
         /// <returns></returns>
-        public object CopyToWordDatum()
+        public object CopyAsSWordDatum()
         {
             short min, max;
             SWord_Datum NewCopy;

@@ -10,7 +10,7 @@ namespace SellaLia
     /// Machinery common to all Datum types.
     /// It is not intended to be used directly, create an instance of a derived type.
     /// </summary> 
-    public abstract partial class DatumBase4 : Datum_Convert_Interface
+    public abstract partial class DatumBase_Int16 : Datum_Convert_Interface
     {
         #region Pure_Virtual
 
@@ -64,7 +64,7 @@ namespace SellaLia
 
         #region Constructors
 
-        public DatumBase4(string Name1, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -73,7 +73,7 @@ namespace SellaLia
             Initialize(CommonDefs.End_Addr_Static);
         }
 
-        public DatumBase4(string Name1, ValueType Address1, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, ValueType Address1, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -82,7 +82,7 @@ namespace SellaLia
             Initialize(Address1);
         }
 
-        public DatumBase4(string Name1, Int16 min, Int16 max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, Int16 min, Int16 max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -93,7 +93,7 @@ namespace SellaLia
             Initialize(CommonDefs.End_Addr_Static);
         }
 
-        public DatumBase4(string Name1, ValueType Address1, Int16 min, Int16 max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, ValueType Address1, Int16 min, Int16 max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -104,7 +104,7 @@ namespace SellaLia
             Initialize(Address1);
         }
 
-        public DatumBase4(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
@@ -115,7 +115,7 @@ namespace SellaLia
             Initialize(CommonDefs.End_Addr_Static);
         }
 
-        public DatumBase4(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
+        public DatumBase_Int16(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
         {
             The_Name = Name1;
             Read_Only_Value = Read_Only1;

@@ -6,7 +6,7 @@ using System.Windows.Forms;
 
 namespace SellaLia
 {
-    public abstract partial class DatumBase3 : Datum_Convert_Interface
+    public abstract partial class DatumBase_UInt16 : Datum_Convert_Interface
     {
         protected enum Max_Min_Init_Enum : byte { None, Values, Delegates }
         
@@ -69,7 +69,7 @@ namespace SellaLia
         #endregion --Accessors
 
         #region Constructor
-        public DatumBase3(String Name1, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, Boolean Read_Only1)
         {
             The_Name = Name1;
 
@@ -80,7 +80,7 @@ namespace SellaLia
             Initialize(Module1.base_address);
         }
 
-        public DatumBase3(String Name1, System.ValueType Address1, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, System.ValueType Address1, Boolean Read_Only1)
         {
             The_Name = Name1;
 
@@ -91,7 +91,7 @@ namespace SellaLia
             Initialize(Address1);
         }
 
-        public DatumBase3(String Name1, UInt16 min, UInt16 max, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, UInt16 min, UInt16 max, Boolean Read_Only1)
         {
             The_Name = Name1;
 
@@ -106,7 +106,7 @@ namespace SellaLia
             Initialize(Module1.base_address);
         }
 
-        public DatumBase3(String Name1, System.ValueType Address1, UInt16 min, UInt16 max, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, System.ValueType Address1, UInt16 min, UInt16 max, Boolean Read_Only1)
         {
             The_Name = Name1;
 
@@ -121,7 +121,7 @@ namespace SellaLia
             Initialize(Address1);
         }
 
-        public DatumBase3(String Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
         {
             The_Name = Name1;
 
@@ -136,7 +136,7 @@ namespace SellaLia
             Initialize(Module1.base_address);
         }
 
-        public DatumBase3(String Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
+        public DatumBase_UInt16(String Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
         {
             The_Name = Name1;
 
