@@ -38,8 +38,8 @@ namespace SellaLia {
 			Our_Turn = new ManualResetEvent(true);
 			theDevice_Found = new bool[14];
 			packet_builder = new Packet_Builder_Class();
-			PC_Rx_OnTime_Stat = (RX_Stat_Class*)Module1.@new((uint)sizeof(RX_Stat_Class));
-			default_timeouts = (_COMMTIMEOUTS*)Module1.@new((uint)sizeof(_COMMTIMEOUTS));
+			PC_Rx_OnTime_Stat = (RX_Stat_Class*)Globals.@new((uint)sizeof(RX_Stat_Class));
+			default_timeouts = (_COMMTIMEOUTS*)Globals.@new((uint)sizeof(_COMMTIMEOUTS));
 			TX_Msg_Track = new TX_Tracking_Struct();
 			TXSI_Network_Mode = new TX_Sched_Item_NM_Relinquish_Class();
 			Default_Device_Found_Handler = Default_Device_Found_Handler_CB;
@@ -154,18 +154,18 @@ namespace SellaLia {
 		private unsafe void Cleaning_Up_Unmanaged_Resources()
 		{
 			CloseComPort();
-			_ds30Loader_.Common.delete((void*)PC_Rx_OnTime_Stat, 72u);
+			Globals.delete(PC_Rx_OnTime_Stat);
 			PC_Rx_OnTime_Stat = null;
-			_ds30Loader_.Common.delete((void*)default_timeouts, 20u);
+			Globals.delete(default_timeouts);
 			default_timeouts = null;
 		}
 		public unsafe bool CloseComPort()
 		{
 			if ((void *)0u != hCOMPort) {
-				_ds30Loader_.Common.CloseHandle(hCOMPort);
+				Common.CloseHandle(hCOMPort);
 				hCOMPort = (void *)0u;
 			}
-			_ds30Loader_.Common.delete(packet_builder.noise_obj);
+			Globals.delete(packet_builder.noise_obj);
 			packet_builder.noise_obj = null;
 			return true;
 		}
@@ -179,9 +179,9 @@ namespace SellaLia {
 			// nothing sent on a closed port is still awaited
 			Is_Our_Turn = true;
 			TX_Msg_Track.TX_Message = null;
-			packet_builder.noise_obj = (Rx_Noise_Class*)Module1.@new((uint)sizeof(Rx_Noise_Class));
+			packet_builder.noise_obj = (Rx_Noise_Class*)Globals.@new((uint)sizeof(Rx_Noise_Class));
 			packet_builder.ClearState();
-			hCOMPort = _ds30Loader_.Common.CreateFile(port);
+			hCOMPort = Common.CreateFile(port);
 			if ((void *)0 == hCOMPort)
 				Last_COM_Error = "Error opening COM port " + port + "\nExtended Message: " + Get_Last_COM_Error();
 			else if (!SetTimeouts(Idle_Read_Timeout, Write_Timeout) || !DiscardBuffers())
@@ -198,7 +198,7 @@ namespace SellaLia {
 			uint count = 0;
 			if (!SetTimeouts(timeout, Write_Timeout))
 				return;
-			if (0 == _ds30Loader_.Common.ReadFile(hCOMPort, packet_builder.getBuffer(), packet_builder.getBytes_requested(), &count)) {
+			if (0 == Common.ReadFile(hCOMPort, packet_builder.getBuffer(), packet_builder.getBytes_requested(), &count)) {
 				Last_COM_Error = "Error reading COM port " + Last_COM_Port_Used + "\nExtended Message: " + Get_Last_COM_Error();
 				COM_Close_Reason = COM_Close_Reason_Enum.Read_Error;
 				Set_Break_Reason(Break_Reason_Enum.Shutdown);
@@ -228,7 +228,7 @@ namespace SellaLia {
 			message.setAsTransmitted();
 			byte* frame = (byte*)message.Packet->data;
 			uint count = 0;
-			if (0 == _ds30Loader_.Common.WriteFile(hCOMPort, frame, frame[1] + 2u, &count)) {
+			if (0 == Common.WriteFile(hCOMPort, frame, frame[1] + 2u, &count)) {
 				Last_COM_Error = "Error writing COM port " + Last_COM_Port_Used + "\nExtended Message: " + Get_Last_COM_Error();
 				COM_Close_Reason = COM_Close_Reason_Enum.Write_Error;
 				Set_Break_Reason(Break_Reason_Enum.Shutdown);
@@ -242,7 +242,7 @@ namespace SellaLia {
 		// The accepted bytes and on-time answers, for the statistics events the RX scheduler raises now and then.
 		public unsafe void Raise_Statistics_Events() {
 			PC_Rx_OnTime_update();
-			Module1.amr(packet_builder.PC_Acc_Bytes_Stat);
+			packet_builder.PC_Acc_Bytes_Stat->update_Running_Stats();
 			raise_PC_Accepted_Bytes_Event(good_byte_percent);
 			raise_PC_RX_OnTime_Event(PC_Rx_OnTime_Stat->Device_Percentages());
 		}
@@ -315,7 +315,7 @@ namespace SellaLia {
 		}
 		public unsafe bool DiscardBuffers()
 		{
-			if (0 == _ds30Loader_.Common.PurgeComm(hCOMPort, PURGE_FLAGS.PURGE_TXCLEAR | PURGE_FLAGS.PURGE_TXABORT | PURGE_FLAGS.PURGE_RXCLEAR | PURGE_FLAGS.PURGE_RXABORT))
+			if (0 == Common.PurgeComm(hCOMPort, PURGE_FLAGS.PURGE_TXCLEAR | PURGE_FLAGS.PURGE_TXABORT | PURGE_FLAGS.PURGE_RXCLEAR | PURGE_FLAGS.PURGE_RXABORT))
 			{
 				Last_COM_Error = "Discarding the i/o buffers for COM port " + Last_COM_Port_Used + "Failed";
 				COM_Close_Reason = COM_Close_Reason_Enum.Set_Parameters;
@@ -333,7 +333,7 @@ namespace SellaLia {
 			default_timeouts->ReadTotalTimeoutMultiplier = 1u;
 			default_timeouts->WriteTotalTimeoutConstant = (uint)tx_timeout;
 			default_timeouts->WriteTotalTimeoutMultiplier = 1u;
-			if (_ds30Loader_.Common.SetCommTimeouts(hCOMPort, default_timeouts) == 0)
+			if (Common.SetCommTimeouts(hCOMPort, default_timeouts) == 0)
 			{
 				string str = new System.ComponentModel.Win32Exception(System.Runtime.InteropServices.Marshal.GetLastWin32Error()).Message;
 				Last_COM_Error = "Error in COM_Resource::SetTimeouts() COM port " + Last_COM_Port_Used + "\nExtended Message: " + str;
@@ -347,7 +347,7 @@ namespace SellaLia {
 		}
 		public string Get_Last_COM_Error() {
 			int error_code = System.Runtime.InteropServices.Marshal.GetLastWin32Error();
-			string str = _ds30Loader_.Common.FormatMessage(error_code);
+			string str = Common.FormatMessage(error_code);
 			return str;
 		}
 		public void Clear_Devices_Found()
@@ -446,7 +446,7 @@ namespace SellaLia {
 			return timeouts_obj->get_read();
 		}
 		unsafe private void Send_Bad_COM_bytes(byte* byte_arr, byte length) {
-			string bad_bytes = new string(_ds30Loader_.Common.ring_extract(byte_arr, 4, length));
+			string bad_bytes = new string(Common.ring_extract(byte_arr, 4, length));
 			Rx_Error_Event_Delegate clone = Rx_Error_Event;
 			if (clone != null) {
 				clone(bad_bytes);

@@ -25,8 +25,8 @@ namespace SellaLia
             The_Name = Name1;
             The_Next_Value = new byte[Size];
             The_Last_Value = new byte[Size];
-            The_Address = Module1.yy;
-            Module1.yy = (ushort)(The_Address + Size);
+            The_Address = Globals.Next_Address;
+            Globals.Next_Address = (ushort)(The_Address + Size);
         }
 
         public virtual byte Data_Size { get { return (byte)The_Next_Value.Length; } }

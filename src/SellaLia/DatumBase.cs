@@ -330,7 +330,7 @@ namespace SellaLia
             this.The_Name = Name1;
             this.Read_Only_Value = Read_Only1;
             this.max_min_init_status = DatumBase.Max_Min_Init_Enum.None;
-            this.Initialize((ValueType)Module1.yy);
+            this.Initialize(Globals.Next_Address);
         }
 
         public DatumBase(string Name1, ValueType Address1, bool Read_Only1)
@@ -348,7 +348,7 @@ namespace SellaLia
             this.default_max = max;
             this.default_min = min;
             this.max_min_init_status = DatumBase.Max_Min_Init_Enum.Values;
-            this.Initialize((ValueType)Module1.yy);
+            this.Initialize(Globals.Next_Address);
         }
 
         public DatumBase(string Name1, ValueType Address1, double min, double max, bool Read_Only1)
@@ -368,7 +368,7 @@ namespace SellaLia
             this.Max_Value = max;
             this.Min_Value = min;
             this.max_min_init_status = DatumBase.Max_Min_Init_Enum.Delegates;
-            this.Initialize((ValueType)Module1.yy);
+            this.Initialize(Globals.Next_Address);
         }
 
         public DatumBase(string Name1, ValueType Address1, DatumBase.Get_Limit_Delegate min, DatumBase.Get_Limit_Delegate max, bool Read_Only1)
@@ -393,7 +393,7 @@ namespace SellaLia
             {
                 this.The_Address = (ushort)Address1;
                 int dataSize = (int)this.Data_Size;
-                Module1.yy =  (ushort)((uint)(ushort)Address1 + (uint)(ushort)dataSize);
+                Globals.Next_Address =  (ushort)((uint)(ushort)Address1 + (uint)(ushort)dataSize);
             }
             this.Last_Error_Message_Value = "";
             this.Initialize_Max_Min();

@@ -197,7 +197,7 @@ namespace SellaLia
             The_Name = Name1;
             Read_Only_Value = Read_Only1;
             max_min_init_status = Max_Min_Init_Enum.None;
-            Initialize((System.ValueType)Module1.yy);
+            Initialize(Globals.Next_Address);
         }
         public DatumBase_Byte(string Name1, System.ValueType Address1, bool Read_Only1)
         {
@@ -213,7 +213,7 @@ namespace SellaLia
             default_max = max;
             default_min = min;
             max_min_init_status = Max_Min_Init_Enum.Values;
-            Initialize((System.ValueType)Module1.yy);
+            Initialize(Globals.Next_Address);
         }
         public DatumBase_Byte(string Name1, System.ValueType Address1, Byte min, Byte max, bool Read_Only1)
         {
@@ -232,7 +232,7 @@ namespace SellaLia
             Max_Value = max;
             Min_Value = min;
             max_min_init_status = Max_Min_Init_Enum.Delegates;
-            Initialize((System.ValueType)Module1.yy);
+            Initialize(Globals.Next_Address);
         }
         public DatumBase_Byte(string Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, bool Read_Only1)
         {
@@ -253,7 +253,7 @@ namespace SellaLia
             {
                 The_Address = (UInt16)(object)Address1;
                 int size = Data_Size;
-                Module1.yy = (UInt16)((UInt16)(object)Address1 + size);
+                Globals.Next_Address = (UInt16)((UInt16)(object)Address1 + size);
             }
 
             Last_Error_Message_Value = "";

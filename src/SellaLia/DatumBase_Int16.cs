@@ -70,7 +70,7 @@ namespace SellaLia
             Read_Only_Value = Read_Only1;
             max_min_init_status = Max_Min_Init_Enum.None;
 
-            Initialize(CommonDefs.End_Addr_Static);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_Int16(string Name1, ValueType Address1, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
@@ -90,7 +90,7 @@ namespace SellaLia
             default_min = min;
             max_min_init_status = Max_Min_Init_Enum.Values;
 
-            Initialize(CommonDefs.End_Addr_Static);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_Int16(string Name1, ValueType Address1, Int16 min, Int16 max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
@@ -112,7 +112,7 @@ namespace SellaLia
             Min_Value = min;
             max_min_init_status = Max_Min_Init_Enum.Delegates;
 
-            Initialize(CommonDefs.End_Addr_Static);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_Int16(string Name1, ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)] bool Read_Only1)
@@ -142,10 +142,10 @@ namespace SellaLia
                 // the address is the '(address_t)(void *)Address1'.  which is a updated index.
                 The_Address = (UInt16)Address1;
 
-                // make sure to update the CommonDefs.End_Addr_Static' element in case this
+                // make sure to update the Globals.Next_Address' element in case this
                 // is the last element in the chain.
                 size = Data_Size;
-                CommonDefs.End_Addr_Static = (UInt16)((UInt16)Address1 + size);
+                Globals.Next_Address = (UInt16)((UInt16)Address1 + size);
             }
 
             Last_Error_Message_Value = "";

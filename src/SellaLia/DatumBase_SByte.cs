@@ -40,7 +40,7 @@ namespace SellaLia
       The_Name = Name1;
       Read_Only_Value = Read_Only1;
       max_min_init_status = Max_Min_Init_Enum.None;
-      Initialize(Module1.GLOBAL_ADDRESS_CALC);
+      Initialize(Globals.Next_Address);
     }
 
     //---------------------------------------------------------
@@ -60,7 +60,7 @@ namespace SellaLia
       default_max = max;
       default_min = min;
       max_min_init_status = Max_Min_Init_Enum.Values;
-      Initialize(Module1.GLOBAL_ADDRESS_CALC);
+      Initialize(Globals.Next_Address);
     }
 
     //---------------------------------------------------------
@@ -81,7 +81,7 @@ namespace SellaLia
       this.Max_Value = max;
       this.Min_Value = min;
       max_min_init_status = Max_Min_Init_Enum.Delegates;
-      Initialize(Module1.GLOBAL_ADDRESS_CALC);
+      Initialize(Globals.Next_Address);
     }
 
     //---------------------------------------------------------
@@ -111,7 +111,7 @@ namespace SellaLia
         {
           The_Address = (ushort)((ushort)Address1);
           int Size = Data_Size;
-          Module1.GLOBAL_ADDRESS_CALC = (ushort)((ushort)Address1 + Size);
+          Globals.Next_Address = (ushort)((ushort)Address1 + Size);
         }
 
       Last_Error_Message_Value = "";

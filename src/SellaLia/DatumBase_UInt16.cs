@@ -77,7 +77,7 @@ namespace SellaLia
 
             max_min_init_status = Max_Min_Init_Enum.None;
 
-            Initialize(Module1.base_address);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_UInt16(String Name1, System.ValueType Address1, Boolean Read_Only1)
@@ -103,7 +103,7 @@ namespace SellaLia
 
             max_min_init_status = Max_Min_Init_Enum.Values;
 
-            Initialize(Module1.base_address);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_UInt16(String Name1, System.ValueType Address1, UInt16 min, UInt16 max, Boolean Read_Only1)
@@ -133,7 +133,7 @@ namespace SellaLia
 
             max_min_init_status = Max_Min_Init_Enum.Delegates;
 
-            Initialize(Module1.base_address);
+            Initialize(Globals.Next_Address);
         }
 
         public DatumBase_UInt16(String Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, Boolean Read_Only1)
@@ -162,7 +162,7 @@ namespace SellaLia
             {
                 The_Address = (UInt16)Address1;
                 Int32 my_data_size = Data_Size;
-                Module1.base_address = (UInt16)((UInt16)Address1 + my_data_size);
+                Globals.Next_Address = (UInt16)((UInt16)Address1 + my_data_size);
             }
 
             Last_Error_Message_Value = "";

@@ -159,7 +159,7 @@ namespace SellaLia
         Errortext = String.Format("Dump file \"{0}\": EEPROM format {1} not supported", filepath, the_EEPROM_format);
         return false;
       }
-      if (!Module1.amh(ids, ref availMultiDevice, ref Errortext))
+      if (!Globals.IDs_to_devices_available(ids, ref availMultiDevice, ref Errortext))
       {
         return false;
       }

@@ -56,7 +56,7 @@ namespace SellaLia
         }
 
         // convert datums to device specific and convert from "dump" version1 to "dump" version2
-        Module1.amf(multiNVM_Data, true, ref changed);
+        Globals.commit_NVM(multiNVM_Data, true, ref changed);
 
         // write CSV data to file
         ostdCSV_Valve.Comments = DumpFile.DateTimeCode;
@@ -78,7 +78,7 @@ namespace SellaLia
 
         ostdCSV_Valve.Comments = DumpFile.DateTimeCode;
         // convert datums to device specific
-        Module1.amf(multiNVM_Data, multiDevWriteEnArr, true, ref changed);
+        Globals.commit_NVM(multiNVM_Data, multiDevWriteEnArr, true, ref changed);
         // write to file
         if (!ostdCSV_Valve.write(multiNVM_Data, multiDevWriteEnArr, ref Errortext)) 
         { return false; }
@@ -152,7 +152,7 @@ namespace SellaLia
               return false;
             }
             
-            Module1.amf(file_Data, multiDevWriteEnArr, true, ref changed);
+            Globals.commit_NVM(file_Data, multiDevWriteEnArr, true, ref changed);
             if (!dmpFile.write(file_Data, multiDevWriteEnArr, ref Errortext))
             { return false; }
           }
@@ -243,7 +243,7 @@ namespace SellaLia
         return false;
       }
       bool[] map_device_ID_to_section_BOOLS = null;
-      if (!Module1.amh(map_device_ID_to_section, ref map_device_ID_to_section_BOOLS, ref Errortext))
+      if (!Globals.IDs_to_devices_available(map_device_ID_to_section, ref map_device_ID_to_section_BOOLS, ref Errortext))
       {
         // errortext set in function
         return false;

@@ -580,7 +580,7 @@ namespace SellaLia
 						return;
 					}
 				}
-				string deviceName = Module1.amk();
+				string deviceName = Globals.Controller_Device_Name();
 				bool flag7 = deviceName == null;
 				if (flag7)
 				{

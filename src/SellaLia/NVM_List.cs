@@ -52,7 +52,7 @@ namespace SellaLia {
         public NVM_List() {
             NVM_Datum_Array = null;
             NVM_Data_Array_A_to_I = null;
-            UDWord_Datum.clear_last_address();
+            UDWord_Datum.clear_next_address();
         }
 
         protected NVM_List(Datum_Convert_Interface[] _NVM_Datum_Array) {

@@ -3,9 +3,8 @@
 // void*, so null means "no port" (descriptor 0 is stdin). Non-zero results mean success.
 using System.Collections.Generic;
 using System.Runtime.InteropServices;
-using SellaLia;
 
-namespace _ds30Loader_
+namespace SellaLia
 {
     public static unsafe partial class Common
     {

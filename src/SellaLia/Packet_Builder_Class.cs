@@ -18,10 +18,10 @@ namespace SellaLia
 
         public unsafe Packet_Builder_Class()
         {
-            noise_obj = (Rx_Noise_Class*)Module1.@new((uint)sizeof(Rx_Noise_Class));
-            PC_Acc_Bytes_Stat = (RX_Stat_Class*)Module1.@new((uint)sizeof(RX_Stat_Class));
-            buffer = (Packet_Data_Struct*)Module1.@new(49u);
-            CRC_obj = (Calculate_CRC_Class*)Module1.@new((uint)sizeof(Calculate_CRC_Class));
+            noise_obj = (Rx_Noise_Class*)Globals.@new((uint)sizeof(Rx_Noise_Class));
+            PC_Acc_Bytes_Stat = (RX_Stat_Class*)Globals.@new((uint)sizeof(RX_Stat_Class));
+            buffer = (Packet_Data_Struct*)Globals.@new(49u);
+            CRC_obj = (Calculate_CRC_Class*)Globals.@new((uint)sizeof(Calculate_CRC_Class));
             noCRC = false;
             new_packet_type = null;
             setState(Receiver_State_Enum.TXBLOCK_CHR);
@@ -51,7 +51,7 @@ namespace SellaLia
                     SV_Packet_Class packet = new SV_Packet_Class();
                     packet.data = buffer;
                     new_packet_type = SV_Message.Get_PM_Type(&packet);
-                    if (!Module1.amy(PC_Acc_Bytes_Stat, (byte)(frame[1] + 2), (byte)0))
+                    if (!Globals.Stat_Add_Bytes(PC_Acc_Bytes_Stat, (byte)(frame[1] + 2), (byte)0))
                         throw new ApplicationException("RX_Stat_Class: failed updating performance counters.");
                     setState(Receiver_State_Enum.Done);
                     return (sbyte)(new_packet_type == null ? BuildPacket_Enum.Unknown_Pkt_Type : BuildPacket_Enum.Done);
@@ -62,7 +62,7 @@ namespace SellaLia
         /// <summary>After BuildPacket returned Done or Unknown_Pkt_Type: a new packet holding a copy of the frame.</summary>
         public unsafe SV_Packet_Class* New_Packet()
         {
-            SV_Packet_Class* packet = Module1.anc((SV_Packet_Class*)Module1.@new(28u), (Packet_Data_Struct*)Module1.@new(49u));
+            SV_Packet_Class* packet = Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new(28u), (Packet_Data_Struct*)Globals.@new(49u));
             *packet->data = *buffer;
             return packet;
         }
@@ -115,7 +115,7 @@ namespace SellaLia
             Packet_Data_Struct* packet_Data_StructPtr = buffer;
             byte num = *((byte*)packet_Data_StructPtr + 1L);
             if ((uint)(byte)((uint)num - 2U) <= 48U)
-                Module1.aml((void*)((long)(byte)num + (long)packet_Data_StructPtr), 2U, (void*)_CRC_buffer, 2U);
+                Globals.memcpy_s((void*)((long)(byte)num + (long)packet_Data_StructPtr), 2U, (void*)_CRC_buffer, 2U);
         }
 
         /// <summary>Change the state in a uniform manner.</summary>
@@ -143,8 +143,8 @@ namespace SellaLia
         /// <summary>Like reject, but takes an argument.</summary>
         protected unsafe void ireject(byte count)
         {
-            Module1.any(noise_obj, (byte*)buffer, count);
-            if (!Module1.amy(PC_Acc_Bytes_Stat, (byte)0, count))
+            Globals.Noise_Add(noise_obj, (byte*)buffer, count);
+            if (!Globals.Stat_Add_Bytes(PC_Acc_Bytes_Stat, (byte)0, count))
                 throw new ApplicationException("RX_Stat_Class: failed updating performance counters.");
             setState(Receiver_State_Enum.TXBLOCK_CHR);
         }
@@ -168,7 +168,7 @@ namespace SellaLia
         /// </summary>
         public static unsafe ISV_Message convert_to_message(string Line)
         {
-            SV_Packet_Class* sVPacketClassPtr = Module1.anq(Line);
+            SV_Packet_Class* sVPacketClassPtr = Globals.Packet_From_CSV_Line(Line);
             if (sVPacketClassPtr != null)
             {
                 Type pmType = SV_Message.Get_PM_Type(sVPacketClassPtr);
@@ -186,15 +186,15 @@ namespace SellaLia
             Rx_Noise_Class* rxNoiseClassPtr = noise_obj;
             if ((IntPtr)rxNoiseClassPtr != (IntPtr)0)
             {
-                Module1.anx(rxNoiseClassPtr);
-                Module1.delete((void*)rxNoiseClassPtr);
+                Globals.Noise_Clear(rxNoiseClassPtr);
+                Globals.delete((void*)rxNoiseClassPtr);
             }
-            Module1.delete((void*)PC_Acc_Bytes_Stat);
-            Module1.delete((void*)buffer);
+            Globals.delete((void*)PC_Acc_Bytes_Stat);
+            Globals.delete((void*)buffer);
             Calculate_CRC_Class* calculateCrcClassPtr = CRC_obj;
             if ((IntPtr)calculateCrcClassPtr == (IntPtr)0)
                 return;
-            Module1.delete((void*)calculateCrcClassPtr);
+            Globals.delete((void*)calculateCrcClassPtr);
         }
 
         public void ClearState()
@@ -206,7 +206,7 @@ namespace SellaLia
         {
             if (available_byte_count == (byte)0)
             {
-                if (Module1.amr(PC_Acc_Bytes_Stat))
+                if (PC_Acc_Bytes_Stat->update_Running_Stats())
                     return BuildPacket_Enum.Building;
                 throw new ApplicationException("RX_Stat_Class: failed updating performance counters.");
             }
@@ -233,7 +233,7 @@ namespace SellaLia
                         available_byte_count = (byte)((int)received - (int)next_start);
                         ireject(next_start);
                         Packet_Data_Struct* packet_Data_StructPtr1 = buffer;
-                        Module1.amm((void*)packet_Data_StructPtr1, (byte)49, (void*)((byte*)packet_Data_StructPtr1 + (long)next_start), available_byte_count);
+                        Globals.memmove_s((void*)packet_Data_StructPtr1, (byte)49, (void*)((byte*)packet_Data_StructPtr1 + (long)next_start), available_byte_count);
                     }
                     else
                         ireject((byte)received);

@@ -124,7 +124,7 @@ namespace SellaLia
             string[] array = new string[2];
             array[0] = Convert.ToString(*(ushort*)ptr);
             array[1] = Convert.ToString(*((byte*)ptr + 2));
-            return base.ToCSV(false) + Module1.Return_CSV_Line(array, (byte)array.Length);
+            return base.ToCSV(false) + Globals.Return_CSV_Line(array, (byte)array.Length);
         }
     }
 
@@ -318,7 +318,7 @@ namespace SellaLia
                     while (num < args.Length);
                 }
             }
-            return base.ToCSV(false) + Module1.Return_CSV_Line(args, (byte)args.Length);
+            return base.ToCSV(false) + Globals.Return_CSV_Line(args, (byte)args.Length);
         }
     }
 

@@ -3,12 +3,12 @@ namespace SellaLia
     public partial class SWord_F_Datum : FractionSWordDatumBase
     {
         public SWord_F_Datum(string Name1, Fraction_Format_Enum digits)
-            : base(Name1, Module1.yy, digits, false)
+            : base(Name1, Globals.Next_Address, digits, false)
         {
         }
 
         public SWord_F_Datum(string Name1, Fraction_Format_Enum digits, double min, double max)
-            : base(Name1, Module1.yy, digits, min, max, false)
+            : base(Name1, Globals.Next_Address, digits, min, max, false)
         {
         }
 

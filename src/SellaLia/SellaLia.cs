@@ -84,12 +84,12 @@ namespace SellaLia
         }
         public unsafe Test_Suite_Info_Class(UInt16 _The_Value)
         {
-            info = (info_u*)Module1.@new(2);
+            info = (info_u*)Globals.@new(2);
             *((UInt16*)info) = _The_Value;
         }
         unsafe private void delete_info()
         {
-            Module1.delete(info);
+            Globals.delete(info);
             info = null;
         }
         protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
@@ -111,51 +111,51 @@ namespace SellaLia
         {
             get
             {
-                return Module1.get_time_left_ms(uTimeouts);
+                return Globals.get_time_left_ms(uTimeouts);
             }
         }
         public unsafe UInt16 time_elapsed_ms
         {
             get
             {
-                return Module1.get_time_elapsed_ms(uTimeouts);
+                return Globals.get_time_elapsed_ms(uTimeouts);
             }
         }
         public unsafe UInt16 timeout_ms
         {
             get
             {
-                return Module1.get_timeout_ms(uTimeouts);
+                return Globals.get_timeout_ms(uTimeouts);
             }
             set
             {
-                Module1.set_timeout_ms(uTimeouts, value);
+                Globals.set_timeout_ms(uTimeouts, value);
             }
         }
         public unsafe Timeouts_Class(UInt16 _timeout_ms)
         {
-            uTimeouts = Module1.aqg((Timeouts_uClass*)Module1.@new(32u), _timeout_ms);
+            uTimeouts = Globals.Timeouts_Init((Timeouts_uClass*)Globals.@new(32u), _timeout_ms);
         }
         unsafe private void delete_uTimeouts()
         {
-            Module1.delete(uTimeouts);
+            Globals.delete(uTimeouts);
             uTimeouts = null;
         }
 
         [return: MarshalAs(UnmanagedType.U1)]
         public unsafe bool Start()
         {
-            return Module1.Start(uTimeouts);
+            return Globals.Start(uTimeouts);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public unsafe bool Update()
         {
-            return Module1.Update(uTimeouts);
+            return Globals.Update(uTimeouts);
         }
         [return: MarshalAs(UnmanagedType.U1)]
         public unsafe bool IsExpired()
         {
-            return Module1.IsExpired(uTimeouts);
+            return Globals.IsExpired(uTimeouts);
         }
 
         protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
@@ -437,12 +437,12 @@ namespace SellaLia
         }
         public unsafe Motor_Fault_Reg_Class(UInt16 _The_Value)
         {
-            mtr_flt_reg = (mtr_flt_reg_Struct*)Module1.@new(2);
+            mtr_flt_reg = (mtr_flt_reg_Struct*)Globals.@new(2);
             *((UInt16*)mtr_flt_reg) = _The_Value;
         }
         unsafe private void delete_mtr_flt_reg()
         {
-            Module1.delete(mtr_flt_reg);
+            Globals.delete(mtr_flt_reg);
             mtr_flt_reg = null;
         }
         public override string ToString()
@@ -642,12 +642,12 @@ namespace SellaLia
         }
         public unsafe Motor_Status_Class(byte _The_Value)
         {
-            Motor_Status = (Motor_Status_Struct*)Module1.@new(1);
+            Motor_Status = (Motor_Status_Struct*)Globals.@new(1);
             *(byte*)Motor_Status = _The_Value;
         }
         unsafe private void delete_Motor_Status()
         {
-            Module1.delete(Motor_Status);
+            Globals.delete(Motor_Status);
             Motor_Status = null;
         }
         public override string ToString()
@@ -740,12 +740,12 @@ namespace SellaLia
 
         public unsafe System_Status_Class(byte _The_Value)
         {
-            System_Status = (System_Status_Struct*)Module1.@new(1);
+            System_Status = (System_Status_Struct*)Globals.@new(1);
             *(byte*)System_Status = _The_Value;
         }
         unsafe private void delete_System_Status()
         {
-            Module1.delete(System_Status);
+            Globals.delete(System_Status);
             System_Status = null;
         }
         [return: MarshalAs(UnmanagedType.U1)]
@@ -871,12 +871,12 @@ namespace SellaLia
 
         public unsafe Current_Status_Class(byte _The_Value)
         {
-            Current_Status = (Current_Status_Struct*)Module1.@new(1);
+            Current_Status = (Current_Status_Struct*)Globals.@new(1);
             *(byte*)Current_Status = _The_Value;
         }
         unsafe private void delete_Current_Status()
         {
-            Module1.delete(Current_Status);
+            Globals.delete(Current_Status);
             Current_Status = null;
         }
         [return: MarshalAs(UnmanagedType.U1)]

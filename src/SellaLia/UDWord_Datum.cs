@@ -19,8 +19,8 @@ namespace SellaLia
         {
         }
 
-        public static void clear_last_address() {
-            Module1.lasat_address = 0;
+        public static void clear_next_address() {
+            Globals.Next_Address = 0;
         }
 
         /// <summary>

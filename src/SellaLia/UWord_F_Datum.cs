@@ -3,7 +3,7 @@ namespace SellaLia
     public partial class UWord_F_Datum : FractionUWordDatumBase
     {
         public UWord_F_Datum(string Name1, Fraction_Format_Enum digits)
-            : base(Name1, Module1.yy, digits, false)
+            : base(Name1, Globals.Next_Address, digits, false)
         {
         }
 

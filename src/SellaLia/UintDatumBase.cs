@@ -206,7 +206,7 @@ namespace SellaLia
             this.The_Name = Name1;
             this.Read_Only_Value = Read_Only1;
             this.max_min_init_status = Max_Min_Init_Enum.None;
-            this.Initialize(global::SellaLia.Module1.lasat_address);
+            this.Initialize(Globals.Next_Address);
         }
 
         public UintDatumBase(string Name1, System.ValueType Address1, [MarshalAs(UnmanagedType.U1)]bool Read_Only1)
@@ -224,7 +224,7 @@ namespace SellaLia
             this.default_max = max;
             this.default_min = min;
             this.max_min_init_status = Max_Min_Init_Enum.Values;
-            this.Initialize(global::SellaLia.Module1.lasat_address);
+            this.Initialize(Globals.Next_Address);
         }
 
         public UintDatumBase(string Name1, System.ValueType Address1, uint min, uint max, [MarshalAs(UnmanagedType.U1)]bool Read_Only1)
@@ -244,7 +244,7 @@ namespace SellaLia
             this.Max_Value = max;
             this.Min_Value = min;
             this.max_min_init_status = Max_Min_Init_Enum.Delegates;
-            this.Initialize(global::SellaLia.Module1.lasat_address);
+            this.Initialize(Globals.Next_Address);
         }
 
         public UintDatumBase(string Name1, System.ValueType Address1, Get_Limit_Delegate min, Get_Limit_Delegate max, [MarshalAs(UnmanagedType.U1)]bool Read_Only1)
@@ -266,7 +266,7 @@ namespace SellaLia
             else {
                 this.The_Address = (ushort)Address1;
                 int sz = this.Data_Size;
-                global::SellaLia.Module1.lasat_address = (ushort)((ushort)Address1 + sz);
+                Globals.Next_Address = (ushort)((ushort)Address1 + sz);
             }
             this.Last_Error_Message_Value = "";
             this.Max_Min_Initialize();

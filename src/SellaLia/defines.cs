@@ -40,7 +40,7 @@ namespace SellaLia
                 Timeouts_uClass* ptr = this.timeouts;
                 if ((ptr != null))
                 {
-                    Module1.delete((void*)ptr);
+                    Globals.delete((void*)ptr);
                 }
             }
             }
@@ -50,13 +50,13 @@ namespace SellaLia
             TX_Message = _TX_Message;
             Timeouts_uClass* new_timeouts;
             unsafe{
-            Timeouts_uClass* ptr = (Timeouts_uClass*)Module1.@new(32u);
+            Timeouts_uClass* ptr = (Timeouts_uClass*)Globals.@new(32u);
             bool flag = false;
             try
             {
                 if (ptr != null)
                 {
-                    new_timeouts = Module1.aqg(ptr, (ushort)_TX_Message.Response_Timeout);
+                    new_timeouts = Globals.Timeouts_Init(ptr, (ushort)_TX_Message.Response_Timeout);
                     flag = true;
                 }
                 else
@@ -69,11 +69,11 @@ namespace SellaLia
             {
                 if (!flag)
                 {
-                    Module1.delete((void*)ptr);
+                    Globals.delete((void*)ptr);
                 }
             }
             timeouts = new_timeouts;
-            return Module1.aqh(new_timeouts);
+            return Globals.Start(new_timeouts);
             }
         }
 
@@ -85,8 +85,8 @@ namespace SellaLia
                 *update_completed = true;
                 return TrackingEnum.NoTracking;
             }
-            *update_completed = Module1.aqi(timeouts);
-            if (Module1.aqf(timeouts))
+            *update_completed = Globals.Update(timeouts);
+            if (!Globals.IsExpired(timeouts))
             {
                 return TrackingEnum.StillTracking;
             }
@@ -120,8 +120,8 @@ namespace SellaLia
         public virtual TX_Tracking_Struct Tracking { get { return (the_tracking); } set { the_tracking = value; } }
 
         // Keep track of <u_n packets received since last completion of mess_n
-        virtual public ushort Received_Packet_Count { get { return Module1.adl; } }
-        virtual public ushort Sent_Packet_Count { get { return Module1.adj; } }
+        virtual public ushort Received_Packet_Count { get { return Globals.Packets_Received; } }
+        virtual public ushort Sent_Packet_Count { get { return Globals.Packets_Sent; } }
         
 
         // Defines the default comm sequence for messages that do not override.
@@ -130,15 +130,15 @@ namespace SellaLia
         // Constructor 2, Copy from an Template Message Object
         unsafe public SV_Message(SV_Message Template)
         {                    
-            SV_Packet_Class* ptr = (SV_Packet_Class*)Module1.@new(28u);
+            SV_Packet_Class* ptr = (SV_Packet_Class*)Globals.@new(28u);
             bool constructed = false;
             SV_Packet_Class* new_packet;
             try
             {
                 if (ptr != null)
                 {
-                    Packet_Data_Struct* packet_data = (Packet_Data_Struct*)Module1.@new(49u);
-                    new_packet = Module1.anc(ptr, packet_data);
+                    Packet_Data_Struct* packet_data = (Packet_Data_Struct*)Globals.@new(49u);
+                    new_packet = Globals.SV_Packet_Init(ptr, packet_data);
                 }
                 else
                 {
@@ -150,7 +150,7 @@ namespace SellaLia
             {
                 if (!constructed)
                 {
-                    Module1.delete((void*)ptr);
+                    Globals.delete((void*)ptr);
                 }
             }
             this.thePacket = new_packet;
@@ -177,8 +177,8 @@ namespace SellaLia
                 SV_Packet_Class* ptr = this.thePacket;
                 if ((ptr != null))
                 {
-                    Module1.ane(ptr);
-                    Module1.delete((void*)ptr);
+                    Globals.SV_Packet_Free_Data(ptr);
+                    Globals.delete((void*)ptr);
                 }
             }
         }
@@ -194,7 +194,7 @@ namespace SellaLia
         // When a message is copied into another message, make sure that the destination inherits what it needs
         virtual public void Copy_Packet_From(ISV_Message Template)
         {
-            avi(Template);
+            Copy_Packet_Data(Template);
         }
 
 
@@ -204,15 +204,15 @@ namespace SellaLia
         }// default handler
         virtual public unsafe void setAsReceived(byte* _CRC_buffer)
         {
-            Module1.anf(Packet, _CRC_buffer);
+            Globals.Packet_Set_As_Received(Packet, _CRC_buffer);
         }
         virtual public void setAsReceived()
         {
-            unsafe{Module1.anf(Packet);}
+            unsafe{Globals.Packet_Set_As_Received(Packet);}
         }
         virtual public void setAsTransmitted()
         {
-            unsafe{Module1.ang(Packet);}
+            unsafe{Globals.Packet_Set_As_Transmitted(Packet);}
         }
         // Returns a string built with comma separated values of the outer message fields
         // Superclasses should add to the end of this string.
@@ -229,7 +229,7 @@ namespace SellaLia
 
         // Constructor 1, a new message of this class from the PC to _Dest
         unsafe public SV_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, Response_Filter_Delegate Resp_Filter)
-            : this(Module1.anc((SV_Packet_Class*)Module1.@new(28u), (Packet_Data_Struct*)Module1.@new(49u)), Resp_Filter)
+            : this(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new(28u), (Packet_Data_Struct*)Globals.@new(49u)), Resp_Filter)
         {
             Format = Expected_Format;
             MLength = Expected_MLength;
@@ -254,16 +254,16 @@ namespace SellaLia
             return Message_Packet.Sender_ID == Next_ID && Message_Packet.Next_ID == ID_types_e.Diagnostic_Computer;
         }
 
-        // time stamp, acronym, sender, next, seq, options, MLength, the frame's bytes in hex (read back by Module1.anq)
+        // time stamp, acronym, sender, next, seq, options, MLength, the frame's bytes in hex (read back by Globals.Packet_From_CSV_Line)
         unsafe virtual public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
         {
             string[] fields = { Get_Timestamp(), Message_Acronym, Sender_ID.ToString(), Next_ID.ToString(), Seq.ToString(),
-                ((byte)Protocol_Option_bits).ToString(), MLength.ToString(), new string(_ds30Loader_.Common.ring_extract(Frame, 0, (byte)(Frame[1] + 2))) };
-            return Module1.Return_CSV_Line(fields, (byte)fields.Length) + (full_line ? "" : ",");
+                ((byte)Protocol_Option_bits).ToString(), MLength.ToString(), new string(Common.ring_extract(Frame, 0, (byte)(Frame[1] + 2))) };
+            return Globals.Return_CSV_Line(fields, (byte)fields.Length) + (full_line ? "" : ",");
         }
 
         // Copies the Template's packet (frame, sequence, time stamp) into this message's packet.
-        unsafe public void avi(ISV_Message Template)
+        unsafe public void Copy_Packet_Data(ISV_Message Template)
         {
             Packet_Data_Struct* data = this.thePacket->data;
             *this.thePacket = *Template.Packet;

@@ -20,7 +20,6 @@ using System.Collections.Generic;
 using System.IO;
 using System.Runtime.InteropServices;
 using SellaLia;
-using Common = _ds30Loader_.Common;
 
 namespace ValveNetwork
 {

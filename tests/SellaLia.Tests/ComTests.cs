@@ -8,7 +8,6 @@ using System.Threading;
 using System.Threading.Tasks;
 using SellaLia;
 using Xunit;
-using Common = _ds30Loader_.Common;
 
 public unsafe class ComTests : IDisposable
 {

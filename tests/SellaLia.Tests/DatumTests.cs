@@ -5,7 +5,7 @@ using System.Threading;
 using SellaLia;
 using Xunit;
 
-// Datums take their addresses from one shared cursor (Module1): tests building them must not run side by side.
+// Datums take their addresses from one shared cursor (Globals): tests building them must not run side by side.
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
 
 public class DatumTests

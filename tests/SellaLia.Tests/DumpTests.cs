@@ -49,7 +49,7 @@ public class DumpTests
         read[3] = NVM_List.Allocate(file.EEPROM_Format);
         read[5] = NVM_List.Allocate(file.EEPROM_Format);
         Assert.True(file.read(read, ref error, ref changed), error);
-        Module1.amf(read, true, ref changed);
+        Globals.commit_NVM(read, true, ref changed);
 
         Assert.True(changed);
         Assert.Equal(Values(saved[3], Datum_Value_Enum.Last_Value), Values(read[3], Datum_Value_Enum.Last_Value));

@@ -1,7 +1,7 @@
 using System;
 using System.Diagnostics;
 
-// The native millisecond timer (Timeouts_uClass, allocated with Module1.@new(32u)) and the Module1
+// The native millisecond timer (Timeouts_uClass, allocated with Globals.@new(32u)) and the Globals
 // helpers that run it. The elapsed time is taken at each update; left, elapsed and expired read
 // that last update.
 namespace SellaLia
@@ -26,10 +26,10 @@ namespace SellaLia
         }
     }
 
-    public static unsafe partial class Module1
+    public static unsafe partial class Globals
     {
         // Constructor: a timer of ms milliseconds, not started.
-        public static Timeouts_uClass* aqg(Timeouts_uClass* timeouts, ushort ms)
+        public static Timeouts_uClass* Timeouts_Init(Timeouts_uClass* timeouts, ushort ms)
         {
             timeouts->start_ticks = 0;
             timeouts->elapsed_ms = 0;
@@ -55,12 +55,5 @@ namespace SellaLia
         public static ushort get_timeout_ms(Timeouts_uClass* timeouts) { return timeouts->timeout_ms; }
 
         public static void set_timeout_ms(Timeouts_uClass* timeouts, ushort ms) { timeouts->timeout_ms = ms; }
-
-        // start, update and "still running" under the names TX_Tracking_Struct calls
-        public static bool aqh(Timeouts_uClass* timeouts) { return Start(timeouts); }
-
-        public static bool aqi(Timeouts_uClass* timeouts) { return Update(timeouts); }
-
-        public static bool aqf(Timeouts_uClass* timeouts) { return !IsExpired(timeouts); }
     }
 }

@@ -1,10 +1,10 @@
-// The firmware loader's part of Module1 and the state of its progress button.
+// The firmware loader's part of Globals and the state of its progress button.
 namespace SellaLia
 {
-    public static unsafe partial class Module1
+    public static unsafe partial class Globals
     {
         // The name of the valve's controller in the ds30Loader device list.
-        public static string amk()
+        public static string Controller_Device_Name()
         {
             return "QuaveVik valve controller";
         }

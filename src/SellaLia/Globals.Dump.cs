@@ -1,17 +1,17 @@
-// Module1's part for dump and CSV files: commit what a file read into the NVM lists,
+// The part of Globals for dump and CSV files: commit what a file read into the NVM lists,
 // and turn a list of device IDs into the 14 "device available" flags.
 namespace SellaLia
 {
-    public static unsafe partial class Module1
+    public static unsafe partial class Globals
     {
-        public static void amf(NVM_List[] multiNVM_Data, bool finalize, ref bool changed)
+        public static void commit_NVM(NVM_List[] multiNVM_Data, bool finalize, ref bool changed)
         {
-            amf(multiNVM_Data, null, finalize, ref changed);
+            commit_NVM(multiNVM_Data, null, finalize, ref changed);
         }
 
         // Commits Next -> Last of the datums marked in writeEnabled (all of a device whose array is null);
         // finalize raises their Committed event, changed is set if any value changed.
-        public static void amf(NVM_List[] multiNVM_Data, bool[][] writeEnabled, bool finalize, ref bool changed)
+        public static void commit_NVM(NVM_List[] multiNVM_Data, bool[][] writeEnabled, bool finalize, ref bool changed)
         {
             for (int i = 0; i < multiNVM_Data.Length; i++)
             {
@@ -29,7 +29,7 @@ namespace SellaLia
             }
         }
 
-        public static bool amh(byte[] ids, ref bool[] avail, ref string Errortext)
+        public static bool IDs_to_devices_available(byte[] ids, ref bool[] avail, ref string Errortext)
         {
             avail = new bool[14];
             foreach (byte id in ids)
