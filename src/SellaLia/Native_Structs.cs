@@ -1,7 +1,7 @@
 using System.Runtime.InteropServices;
 
-// The native parts of the status wrappers (SellaLia.cs, Control_Flags_Class.cs, Ht_Flags_Class.cs,
-// Fault_Code_Class.cs): the raw status fields, bit 0 = least significant bit.
+// The native parts of the status wrappers (Status_Classes.cs, Control_Flags_Class.cs, Ht_Flags_Class.cs,
+// Fault_Codes_Class.cs): the raw status fields, bit 0 = least significant bit.
 namespace SellaLia
 {
     // Test suite info, 16 bits: bits 0-1 Test_Suite_State_Enum, byte 1 the last failed test
