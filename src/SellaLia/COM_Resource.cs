@@ -347,8 +347,7 @@ namespace SellaLia {
 		}
 		public string Get_Last_COM_Error() {
 			int error_code = System.Runtime.InteropServices.Marshal.GetLastWin32Error();
-			string str = Common.FormatMessage(error_code);
-			return str;
+			return Common.FormatMessage(error_code);
 		}
 		public void Clear_Devices_Found()
 		{
@@ -376,8 +375,7 @@ namespace SellaLia {
 			int index = 0;
 			int length = found_array.Length;
 			while (index < length) {
-				bool flag = found_array[index];
-				if (flag) {
+				if (found_array[index]) {
 					count += 1u;
 				}
 				index++;
@@ -415,23 +413,20 @@ namespace SellaLia {
 			}
 		}
 		private void Message_Router(ISV_Message New_RX_Message) {
-			byte temp0 = (byte)(New_RX_Message.Next_ID == ID_types_e.Diagnostic_Computer ? 1 : 0);
-			Is_Our_Turn = temp0 != 0;
+			Is_Our_Turn = New_RX_Message.Next_ID == ID_types_e.Diagnostic_Computer;
 			Raise_Rx_Event(New_RX_Message, Our_Turn.WaitOne(0));
 
-			bool temp = tracking_packet();
-			if (temp)
+			if (tracking_packet())
 			{
-				ID_types_e temp1 = TX_Msg_Track.TX_Message.Next_ID;
-				bool temp2 = Check_Expected_Rx_Event(New_RX_Message);
-				PC_Rx_OnTime_count(temp1, temp2);
+				ID_types_e destination = TX_Msg_Track.TX_Message.Next_ID;
+				bool accepted = Check_Expected_Rx_Event(New_RX_Message);
+				PC_Rx_OnTime_count(destination, accepted);
 			}
 			recent_tx = false;
 
 			int sender_index = (byte)New_RX_Message.Sender_ID;
 			if (theDevice_Found.Length > sender_index) {
-				int index = (byte)New_RX_Message.Sender_ID;
-				if (!theDevice_Found[index]) {
+				if (!theDevice_Found[sender_index]) {
 					Device_Found_Handler(New_RX_Message.Sender_ID, true);
 				}
 			}

@@ -90,8 +90,7 @@ namespace SellaLia
 		{
 			get
 			{
-				COM_485_Class result = this.COM_Manager;
-				return result;
+				return this.COM_Manager;
 			}
 			set
 			{
@@ -103,8 +102,7 @@ namespace SellaLia
 		{
 			get
 			{
-				string result = this.LastCOM_Port_Name;
-				return result;
+				return this.LastCOM_Port_Name;
 			}
 		}
 
@@ -112,8 +110,7 @@ namespace SellaLia
 		{
 			get
 			{
-				string result = this.theDirPath;
-				return result;
+				return this.theDirPath;
 			}
 			set
 			{
@@ -125,8 +122,7 @@ namespace SellaLia
 		{
 			get
 			{
-				int result = this.desktopx;
-				return result;
+				return this.desktopx;
 			}
 			set
 			{
@@ -138,8 +134,7 @@ namespace SellaLia
 		{
 			get
 			{
-				int result = this.desktopy;
-				return result;
+				return this.desktopy;
 			}
 			set
 			{
@@ -151,15 +146,13 @@ namespace SellaLia
 		{
 			get
 			{
-				bool result = this._COM_Reopened;
-				return result;
+				return this._COM_Reopened;
 			}
 		}
 
 		public void set_device([In] ID_types_e device_id)
 		{
-			bool flag = device_id == ID_types_e.Undefined;
-			if (flag)
+			if (device_id == ID_types_e.Undefined)
 			{
 				this.Command_Message_Packet.Next_ID = ID_types_e.Diagnostic_Computer;
 				this.Protocol_Message_Packet.Next_ID = ID_types_e.Diagnostic_Computer;
@@ -181,8 +174,7 @@ namespace SellaLia
 
 		private void DisposeComponents()
 		{
-			bool flag = this.components != null;
-			if (flag)
+			if (this.components != null)
 			{
 				this.components.Dispose();
 			}
@@ -234,13 +226,11 @@ namespace SellaLia
 
 		protected void LoadFirmware_CB_Invoke(ISI_Finished Tx_Scheduler_Item, Finished_Reason_Enum reason)
 		{
-			bool flag = reason == Finished_Reason_Enum.Completed;
-			if (flag)
+			if (reason == Finished_Reason_Enum.Completed)
 			{
 				this.COM_Closed_del = new MethodInvoker(this.Scheduler_Exited_CB);
 				this.COM_Manager.COM_Closed += this.COM_Closed_del;
-				bool flag2 = this.Close_485 == null;
-				if (flag2)
+				if (this.Close_485 == null)
 				{
 					this.COM_Manager.setShutdown();
 				}
@@ -258,7 +248,7 @@ namespace SellaLia
 		protected void TX_ResetController_failed()
 		{
 			MessageBox.Show(this, "Failed to send a command for resetting the device", "COM Port Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-			this.Finalize(DialogResult.Cancel);
+			this.Finish(DialogResult.Cancel);
 		}
 
 		protected void Scheduler_Exited_CB()
@@ -282,8 +272,7 @@ namespace SellaLia
 
 		protected void ds30LoaderEventHandler_Invoke(object obj, clsds30EventArgs e)
 		{
-			bool flag = this.DialogResult == DialogResult.None;
-			if (flag)
+			if (this.DialogResult == DialogResult.None)
 			{
 				object[] args = new object[]
 				{
@@ -372,22 +361,19 @@ namespace SellaLia
 			this.btnProgress_state = state;
 		}
 
-		protected void Finalize(DialogResult result)
+		protected void Finish(DialogResult result)
 		{
-			bool flag = this.ds30Event_handler != null;
-			if (flag)
+			if (this.ds30Event_handler != null)
 			{
 				clsds30Events.ds30Event -= this.ds30Event_handler;
 				this.ds30Event_handler = null;
 			}
 			this.Finished_result = result;
-			COM_485_Class com_485_Class = this.COM_Manager;
-			bool flag2 = com_485_Class != null;
-			if (flag2)
+			COM_485_Class com_manager = this.COM_Manager;
+			if (com_manager != null)
 			{
-				COM_Resource cOM = com_485_Class.COM;
-				bool flag3 = cOM != null && !cOM.ComPort_Opened();
-				if (flag3)
+				COM_Resource com = com_manager.COM;
+				if (com != null && !com.ComPort_Opened())
 				{
 					this.Reestablish_COM();
 					return;
@@ -400,12 +386,10 @@ namespace SellaLia
 		{
 			string report = "";
 			StringBuilder strBuilder = new StringBuilder();
-			bool flag = this.COM_Manager.Reconnect(ref report);
-			if (flag)
+			if (this.COM_Manager.Reconnect(ref report))
 			{
 				this._COM_Reopened = true;
-				bool flag2 = this.Protocol_Message_Packet.Next_ID == ID_types_e.Diagnostic_Computer;
-				if (flag2)
+				if (this.Protocol_Message_Packet.Next_ID == ID_types_e.Diagnostic_Computer)
 				{
 					this.Finished_Callback();
 				}
@@ -526,8 +510,7 @@ namespace SellaLia
 			this.DialogResult = DialogResult.None;
 			this._COM_Reopened = true;
 			this.pbLoad.Value = this.pbLoad.Minimum;
-			bool flag = this.Command_Message_Packet.Next_ID != ID_types_e.Diagnostic_Computer;
-			if (flag)
+			if (this.Command_Message_Packet.Next_ID != ID_types_e.Diagnostic_Computer)
 			{
 				this.Text = "Uploading firmware to device \"" + Datatypes.ID_Name_Text(this.Command_Message_Packet.Next_ID) + "\"";
 			}
@@ -535,11 +518,9 @@ namespace SellaLia
 			{
 				this.Text = "Uploading firmware";
 			}
-			bool flag2 = this.desktopx != -1;
-			if (flag2)
+			if (this.desktopx != -1)
 			{
-				bool flag3 = this.desktopy != -1;
-				if (flag3)
+				if (this.desktopy != -1)
 				{
 					this.SetDesktopLocation(this.desktopx, this.desktopy);
 				}
@@ -555,10 +536,9 @@ namespace SellaLia
 			ofd.InitialDirectory = this.theDirPath;
 			ofd.Multiselect = false;
 			ofd.Title = "Open Firmware file";
-			bool flag4 = ofd.ShowDialog() == DialogResult.Cancel;
-			if (flag4)
+			if (ofd.ShowDialog() == DialogResult.Cancel)
 			{
-				this.Finalize(DialogResult.Cancel);
+				this.Finish(DialogResult.Cancel);
 			}
 			else
 			{
@@ -567,25 +547,22 @@ namespace SellaLia
 				this.theDirPath = Path.GetDirectoryName(SelectFile);
 				this.tbxFilePath.Text = this.theFilename;
 				this.LastCOM_Port_Name = this.COM_Manager.COM.Last_COM_Port_Used;
-				bool flag5 = !bds30LoaderInitializeResult;
-				if (flag5)
+				if (!bds30LoaderInitializeResult)
 				{
 					clsds30Loader.Initialize(this.theDirPath, 0, ref bds30LoaderInitializeResult);
 					clsds30Loader.separateThread = true;
-					bool flag6 = !bds30LoaderInitializeResult;
-					if (flag6)
+					if (!bds30LoaderInitializeResult)
 					{
 						MessageBox.Show(this, "ds30Loader library failed to load", "ds30Loader library", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-						this.Finalize(DialogResult.Cancel);
+						this.Finish(DialogResult.Cancel);
 						return;
 					}
 				}
 				string deviceName = Globals.Controller_Device_Name();
-				bool flag7 = deviceName == null;
-				if (flag7)
+				if (deviceName == null)
 				{
 					MessageBox.Show(this, "ds30Loader library failed to load the device", "ds30Loader library device", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-					this.Finalize(DialogResult.Cancel);
+					this.Finish(DialogResult.Cancel);
 				}
 				else
 				{
@@ -602,11 +579,10 @@ namespace SellaLia
 					this.objParserSettings.blSizeP = 1;
 					this.objHex.filename = ofd.FileName;
 					this.objHex.ParseHexFile(this.objParserSettings, false, 0, ref this.bParseResult);
-					bool flag8 = !this.bParseResult;
-					if (flag8)
+					if (!this.bParseResult)
 					{
 						MessageBox.Show(this, "Unable to parse the file \"" + ofd.FileName + "\"", "Unable to parse file", MessageBoxButtons.OK, MessageBoxIcon.Hand);
-						this.Finalize(DialogResult.Cancel);
+						this.Finish(DialogResult.Cancel);
 					}
 					else
 					{
@@ -616,7 +592,7 @@ namespace SellaLia
 						this.objds30Settings.portName = com_port_name;
 						this.objds30Settings.baudRate = 38400;
 						this.objds30Settings.writeFlash = true;
-						object[] param0_m_devicename = new object[]
+						object[] write_parameters = new object[]
 						{
 							this.objDevice,
 							this.objHex,
@@ -624,20 +600,18 @@ namespace SellaLia
 							0,
 							true
 						};
-						this.Param_object = param0_m_devicename;
+						this.Param_object = write_parameters;
 						Thread workthread = new Thread(new ParameterizedThreadStart(this.WriteDevice_relaxed));
 						this.workerthread = workthread;
 						workthread.Name = "QuaveVik Firmware Loader";
 						clsds30Events.ds30EventDelegate ds30Event = new clsds30Events.ds30EventDelegate(this.ds30LoaderEventHandler_Invoke);
 						this.ds30Event_handler = ds30Event;
 						clsds30Events.ds30Event += ds30Event;
-						bool flag13 = this.Ignore_485 != null;
-						if (flag13)
+						if (this.Ignore_485 != null)
 						{
 							this.Ignore_485.Invoke();
 						}
-						bool flag14 = this.Command_Message_Packet.Next_ID != ID_types_e.Diagnostic_Computer;
-						if (flag14)
+						if (this.Command_Message_Packet.Next_ID != ID_types_e.Diagnostic_Computer)
 						{
 							this.COM_Manager.TX_Scheduler.Schedule_Item(this.TX_ResetController);
 						}
@@ -655,12 +629,12 @@ namespace SellaLia
 			switch (this.btnProgress_state)
 			{
 			case Button_State_Enum.Ok:
-				this.Finalize(DialogResult.OK);
+				this.Finish(DialogResult.OK);
 				break;
 			case Button_State_Enum.Cancel:
 				clsds30Loader.Abort();
 				this.workerthread.Join();
-				this.Finalize(DialogResult.Cancel);
+				this.Finish(DialogResult.Cancel);
 				break;
 			}
 		}

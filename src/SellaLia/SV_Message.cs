@@ -32,10 +32,10 @@ namespace SellaLia
             GC.SuppressFinalize(this);
         }
 
-        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
             unsafe{
-            if (A_0)
+            if (disposing)
             {
                 Timeouts_uClass* ptr = this.timeouts;
                 if ((ptr != null))
@@ -51,23 +51,23 @@ namespace SellaLia
             Timeouts_uClass* new_timeouts;
             unsafe{
             Timeouts_uClass* ptr = (Timeouts_uClass*)Globals.@new(32u);
-            bool flag = false;
+            bool constructed = false;
             try
             {
                 if (ptr != null)
                 {
                     new_timeouts = Globals.Timeouts_Init(ptr, (ushort)_TX_Message.Response_Timeout);
-                    flag = true;
+                    constructed = true;
                 }
                 else
                 {
                     new_timeouts = null;
-                    flag = true;
+                    constructed = true;
                 }
             }
             finally
             {
-                if (!flag)
+                if (!constructed)
                 {
                     Globals.delete((void*)ptr);
                 }
@@ -125,19 +125,19 @@ namespace SellaLia
         
 
         // Defines the default comm sequence for messages that do not override.
-        virtual public UInt16 commsequence { get { unsafe{ return (*(ushort*)((byte*)this.thePacket +8)); }} }
+        virtual public UInt16 commsequence { get { unsafe{ return this.thePacket->comm_sequence; }} }
 
         // Constructor 2, Copy from an Template Message Object
         unsafe public SV_Message(SV_Message Template)
         {                    
-            SV_Packet_Class* ptr = (SV_Packet_Class*)Globals.@new(28u);
+            SV_Packet_Class* ptr = (SV_Packet_Class*)Globals.@new((uint)sizeof(SV_Packet_Class));
             bool constructed = false;
             SV_Packet_Class* new_packet;
             try
             {
                 if (ptr != null)
                 {
-                    Packet_Data_Struct* packet_data = (Packet_Data_Struct*)Globals.@new(49u);
+                    Packet_Data_Struct* packet_data = (Packet_Data_Struct*)Globals.@new((uint)sizeof(Packet_Data_Struct));
                     new_packet = Globals.SV_Packet_Init(ptr, packet_data);
                 }
                 else
@@ -170,9 +170,9 @@ namespace SellaLia
             { the_Response_Filter = Resp_Filter; }
         }
 
-        unsafe protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool A_0)
+        unsafe protected virtual void Dispose([MarshalAs(UnmanagedType.U1)] bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 SV_Packet_Class* ptr = this.thePacket;
                 if ((ptr != null))
@@ -223,13 +223,13 @@ namespace SellaLia
         unsafe protected string Get_Timestamp()
         {
             StringBuilder ts = new StringBuilder();
-            ts.AppendFormat("{0:D2}:{1:D2}:{2:D3}", *((ushort*)((byte*)this.Packet + 20)), *((ushort*)((byte*)this.Packet + 22)), *((ushort*)((byte*)this.Packet + 24)));
+            ts.AppendFormat("{0:D2}:{1:D2}:{2:D3}", this.Packet->minute, this.Packet->second, this.Packet->millisecond);
             return ts.ToString();
         }
 
         // Constructor 1, a new message of this class from the PC to _Dest
         unsafe public SV_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, Response_Filter_Delegate Resp_Filter)
-            : this(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new(28u), (Packet_Data_Struct*)Globals.@new(49u)), Resp_Filter)
+            : this(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new((uint)sizeof(SV_Packet_Class)), (Packet_Data_Struct*)Globals.@new((uint)sizeof(Packet_Data_Struct))), Resp_Filter)
         {
             Format = Expected_Format;
             MLength = Expected_MLength;

@@ -65,7 +65,7 @@ namespace SellaLia
 
         // The payload (layout in Native_Packet.cs); the status wrappers are kept and refreshed on each read.
         unsafe public SV_Process_Packet_Message_Struct* Process_Data
-        { get { return (SV_Process_Packet_Message_Struct*)(*(byte**)this.Packet + 5); } }
+        { get { return (SV_Process_Packet_Message_Struct*)(Frame + 5); } }
 
         System_Status_Class the_Current_Mode = new System_Status_Class(0);
         Fault_Codes_Class the_Fault_Codes = new Fault_Codes_Class(0);
@@ -81,16 +81,16 @@ namespace SellaLia
         unsafe public float Lever_Angle { get { return Process_Data->Lever_Angle / 10f; } }
         unsafe public Voltage_Class Valve_Voltage { get { return new Voltage_Class(Process_Data->Valve_Voltage, 16, 65.536); } }
 
-        protected override void Dispose(bool A_0)
+        protected override void Dispose(bool disposing)
         {
-            if (A_0)
+            if (disposing)
             {
                 the_Current_Mode.Dispose();
                 the_Fault_Codes.Dispose();
                 the_Control_Flags.Dispose();
                 the_Current_Status.Dispose();
             }
-            base.Dispose(A_0);
+            base.Dispose(disposing);
         }
     }
     public class SV_Vehicle_Data_Message : SV_Message, ISV_Message
@@ -120,7 +120,7 @@ namespace SellaLia
         }
         unsafe override public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
         {
-            SV_Process_Packet_Message_Struct* ptr = (SV_Process_Packet_Message_Struct*)((SV_Process_Packet_Message_Struct*)(*(byte**)this.Packet + 5));
+            SV_Process_Packet_Message_Struct* ptr = (SV_Process_Packet_Message_Struct*)(Frame + 5);
             string[] array = new string[2];
             array[0] = Convert.ToString(*(ushort*)ptr);
             array[1] = Convert.ToString(*((byte*)ptr + 2));
@@ -138,11 +138,11 @@ namespace SellaLia
         }
 
         unsafe public System_Status_e mode
-        { get { return (System_Status_e)(*(byte**)this.thePacket)[8]; } set { (*(byte**)this.thePacket)[8] = (byte)value; } }
+        { get { return (System_Status_e)((byte*)this.thePacket->data)[8]; } set { ((byte*)this.thePacket->data)[8] = (byte)value; } }
 
         unsafe public string[] ToCSV()
         {
-            SV_Command_Mode_Struct* CMD_ptr = (SV_Command_Mode_Struct*)((SV_Command_Mode_Struct*)(*(byte**)this.thePacket + 8));
+            SV_Command_Mode_Struct* CMD_ptr = (SV_Command_Mode_Struct*)((byte*)this.thePacket->data + 8);
             var arg = new string[1];   
             arg[0] = Convert.ToString((int)((byte*)CMD_ptr)[0]);
 
@@ -161,7 +161,7 @@ namespace SellaLia
 
         unsafe public string[] ToCSV()
         {
-            SV_Command_Com_Silence_Struct* CS_ptr = (SV_Command_Com_Silence_Struct*)((SV_Command_Com_Silence_Struct*)(*(byte**)this.thePacket+8));
+            SV_Command_Com_Silence_Struct* CS_ptr = (SV_Command_Com_Silence_Struct*)((byte*)this.thePacket->data + 8);
             var arg = new string[1];
             arg[0] = Convert.ToString(*(ushort*)CS_ptr);
 
@@ -180,7 +180,7 @@ namespace SellaLia
         }
 
         unsafe public Move_Type_Enum move_type
-        { get { return (Move_Type_Enum)(*(byte**)this.thePacket)[8]; } set { (*(byte**)this.thePacket)[8] = (byte)value; } }
+        { get { return (Move_Type_Enum)((byte*)this.thePacket->data)[8]; } set { ((byte*)this.thePacket->data)[8] = (byte)value; } }
     }
 
     public partial class SV_Command_Message : SV_Message, ISV_Message
@@ -211,7 +211,7 @@ namespace SellaLia
             bool success = false;
             try
             {
-                this.set_command_type();
+                this.set_argument_views();
                 success = true;
             }
             finally
@@ -227,7 +227,7 @@ namespace SellaLia
             bool success = false;
             try
             {
-                set_command_type();                
+                set_argument_views();                
                 success = true;
             }
             finally
@@ -239,12 +239,12 @@ namespace SellaLia
         public SV_Command_Message(ID_types_e _Dest, Protocol_Option_Bits_e _Protocol_Option, cmnd_type_e _Command)
             : base(_Dest, _Protocol_Option, null)
         {
-            unsafe { ((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5))->Command_Type = (byte)_Command; }
-            set_command_type();
+            unsafe { ((SV_Command_Message_Struct*)(Frame + 5))->Command_Type = (byte)_Command; }
+            set_argument_views();
         }
 
         // The views of the command's arguments over the packet.
-        unsafe public void set_command_type()
+        unsafe public void set_argument_views()
         {
             command_mode = new SV_Command_Mode(this.thePacket);
             command_move = new SV_Command_Move(this.thePacket);
@@ -257,65 +257,65 @@ namespace SellaLia
             ushort mask = 0;
             foreach (ID_types_e target in Targets)
                 mask |= (ushort)(1 << (byte)target);
-            ((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5))->Targets = mask;
+            ((SV_Command_Message_Struct*)(Frame + 5))->Targets = mask;
         }
 
         unsafe override public string ToCSV([MarshalAs(UnmanagedType.U1)] bool full_line)
         {
-            SV_Command_Message_Struct* cmdptr = (SV_Command_Message_Struct*)((SV_Command_Message_Struct*)(*(byte**)this.Packet + 5));
+            SV_Command_Message_Struct* cmdptr = (SV_Command_Message_Struct*)(Frame + 5);
             
             string[] cmndarg = null;
             // Get the data fields
-            if (*((byte*)cmdptr + 2) == 0)
+            if (cmdptr->Command_Type == (byte)cmnd_type_e.MODE)
             {
                 cmndarg = command_mode.ToCSV();
             }
 
             var arg = new string[3];
             arg[0] = "";
-            arg[1] = Convert.ToString(*(ushort*)cmdptr);
-            arg[2] = Convert.ToString(*((byte*)cmdptr + 2));
+            arg[1] = Convert.ToString(cmdptr->Targets);
+            arg[2] = Convert.ToString(cmdptr->Command_Type);
 
-            int length1;
+            int arg_count;
             string[] args;
-            int num2;
+            int j;
             
             if (cmndarg != null)
             {
-                length1 = arg.Length;
-                args = new string[cmndarg.Length + length1];
+                arg_count = arg.Length;
+                args = new string[cmndarg.Length + arg_count];
             }
 
             else
             {
-                length1 = arg.Length;
-                args = new string[length1];
+                arg_count = arg.Length;
+                args = new string[arg_count];
             }
 
-            int num = 0;
+            int i = 0;
 
-            if (0 < length1)
+            if (0 < arg_count)
             {
                 do
                 {
-                    args[num] = arg[num];
-                    ++num;
+                    args[i] = arg[i];
+                    ++i;
                 }
-                while (num < arg.Length);
+                while (i < arg.Length);
             }
 
             if (cmndarg != null)
             {
-                num2 = 0;
-                if (num < args.Length)
+                j = 0;
+                if (i < args.Length)
                 {
                     do
                     {
-                        args[num] = cmndarg[num2];
-                        ++num2;
-                        ++num;
+                        args[i] = cmndarg[j];
+                        ++j;
+                        ++i;
                     }
-                    while (num < args.Length);
+                    while (i < args.Length);
                 }
             }
             return base.ToCSV(false) + Globals.Return_CSV_Line(args, (byte)args.Length);
@@ -484,7 +484,7 @@ namespace SellaLia
 
             byte[] our_values = new byte[message_length];
 
-            System.Runtime.InteropServices.Marshal.Copy((IntPtr)(*(byte**)this.Packet + message_offset + 13), our_values, 0, message_length);
+            System.Runtime.InteropServices.Marshal.Copy((IntPtr)(Frame + message_offset + 13), our_values, 0, message_length);
 
             return our_values;
         }

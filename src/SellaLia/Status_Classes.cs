@@ -84,7 +84,7 @@ namespace SellaLia
         }
         public unsafe Test_Suite_Info_Class(UInt16 _The_Value)
         {
-            info = (info_u*)Globals.@new(2);
+            info = (info_u*)Globals.@new((uint)sizeof(info_u));
             *((UInt16*)info) = _The_Value;
         }
         unsafe private void delete_info()
@@ -437,7 +437,7 @@ namespace SellaLia
         }
         public unsafe Motor_Fault_Reg_Class(UInt16 _The_Value)
         {
-            mtr_flt_reg = (mtr_flt_reg_Struct*)Globals.@new(2);
+            mtr_flt_reg = (mtr_flt_reg_Struct*)Globals.@new((uint)sizeof(mtr_flt_reg_Struct));
             *((UInt16*)mtr_flt_reg) = _The_Value;
         }
         unsafe private void delete_mtr_flt_reg()
@@ -642,7 +642,7 @@ namespace SellaLia
         }
         public unsafe Motor_Status_Class(byte _The_Value)
         {
-            Motor_Status = (Motor_Status_Struct*)Globals.@new(1);
+            Motor_Status = (Motor_Status_Struct*)Globals.@new((uint)sizeof(Motor_Status_Struct));
             *(byte*)Motor_Status = _The_Value;
         }
         unsafe private void delete_Motor_Status()
@@ -740,7 +740,7 @@ namespace SellaLia
 
         public unsafe System_Status_Class(byte _The_Value)
         {
-            System_Status = (System_Status_Struct*)Globals.@new(1);
+            System_Status = (System_Status_Struct*)Globals.@new((uint)sizeof(System_Status_Struct));
             *(byte*)System_Status = _The_Value;
         }
         unsafe private void delete_System_Status()
@@ -871,7 +871,7 @@ namespace SellaLia
 
         public unsafe Current_Status_Class(byte _The_Value)
         {
-            Current_Status = (Current_Status_Struct*)Globals.@new(1);
+            Current_Status = (Current_Status_Struct*)Globals.@new((uint)sizeof(Current_Status_Struct));
             *(byte*)Current_Status = _The_Value;
         }
         unsafe private void delete_Current_Status()

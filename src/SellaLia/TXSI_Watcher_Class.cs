@@ -86,13 +86,13 @@ namespace SellaLia
             }
         }
 
-        public void remove(ISI_Finished[] items_to_add)
+        public void remove(ISI_Finished[] items_to_remove)
         {
             ISI_Finished temp;
             int i;
-            for (i = 0; i < items_to_add.Length; ++i)
+            for (i = 0; i < items_to_remove.Length; ++i)
             {
-                temp = items_to_add[i];
+                temp = items_to_remove[i];
                 if (the_watch_list.ContainsKey(temp))
                 {
                     the_watch_list.Remove(temp);

@@ -111,7 +111,7 @@ namespace ValveNetwork
 
         private SV_Message Process_Packet()
         {
-            SV_Process_Packet_Message answer = new SV_Process_Packet_Message(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new(28u), (Packet_Data_Struct*)Globals.@new(49u)));
+            SV_Process_Packet_Message answer = new SV_Process_Packet_Message(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new((uint)sizeof(SV_Packet_Class)), (Packet_Data_Struct*)Globals.@new((uint)sizeof(Packet_Data_Struct))));
             answer.Format = Format_ID_e.Process_Packet_Message;
             answer.MLength = 36;
             SV_Process_Packet_Message_Struct* data = answer.Process_Data;

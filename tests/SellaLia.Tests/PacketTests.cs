@@ -42,7 +42,7 @@ public unsafe class PacketTests
 
     static SV_Process_Packet_Message Process_Packet(ID_types_e sender)
     {
-        var pp = new SV_Process_Packet_Message(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new(28u), (Packet_Data_Struct*)Globals.@new(49u)))
+        var pp = new SV_Process_Packet_Message(Globals.SV_Packet_Init((SV_Packet_Class*)Globals.@new((uint)sizeof(SV_Packet_Class)), (Packet_Data_Struct*)Globals.@new((uint)sizeof(Packet_Data_Struct))))
         { Format = Format_ID_e.Process_Packet_Message, MLength = 36, Sender_ID = sender, Next_ID = ID_types_e.Diagnostic_Computer };
         pp.Process_Data->System_Status = 0x8C;
         pp.Process_Data->Fault_Codes = 0x0005;
