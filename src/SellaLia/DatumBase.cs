@@ -181,10 +181,7 @@ namespace SellaLia
         {
             get
             {
-                int num;
-                if ((num = (double)this.The_Next_Value != (double)this.The_Last_Value ? 1 : 0) != 0)
-                    return num != 0;
-                return num != 0;
+                return this.The_Next_Value != this.The_Last_Value;
             }
         }
 
@@ -392,8 +389,7 @@ namespace SellaLia
             else
             {
                 this.The_Address = (ushort)Address1;
-                int dataSize = (int)this.Data_Size;
-                Globals.Next_Address =  (ushort)((uint)(ushort)Address1 + (uint)(ushort)dataSize);
+                Globals.Next_Address = (ushort)((ushort)Address1 + this.Data_Size);
             }
             this.Last_Error_Message_Value = "";
             this.Initialize_Max_Min();

@@ -251,9 +251,9 @@ namespace SellaLia
             if (Address1 == null) { The_Address = 0; }
             else
             {
-                The_Address = (UInt16)(object)Address1;
+                The_Address = (UInt16)Address1;
                 int size = Data_Size;
-                Globals.Next_Address = (UInt16)((UInt16)(object)Address1 + size);
+                Globals.Next_Address = (UInt16)((UInt16)Address1 + size);
             }
 
             Last_Error_Message_Value = "";

@@ -171,37 +171,37 @@ namespace SellaLia
         public Get_Limit_Delegate Max_Value;
         public Get_Limit_Delegate Min_Value;
 
-        private Next_Changed_Delegate Next_Changed_Delegate;
+        private Next_Changed_Delegate Next_ChangedEvent;
         public virtual event Next_Changed_Delegate Next_Changed
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            add { Next_Changed_Delegate = (Next_Changed_Delegate)System.Delegate.Combine(Next_Changed_Delegate, value); }
+            add { Next_ChangedEvent = (Next_Changed_Delegate)System.Delegate.Combine(Next_ChangedEvent, value); }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            remove { Next_Changed_Delegate = (Next_Changed_Delegate)System.Delegate.Remove(Next_Changed_Delegate, value); }
+            remove { Next_ChangedEvent = (Next_Changed_Delegate)System.Delegate.Remove(Next_ChangedEvent, value); }
         }
 
         protected virtual void raise_Next_Changed(Datum_Convert_Interface value0)
         {
-            Next_Changed_Delegate thisEvent = Next_Changed_Delegate;
+            Next_Changed_Delegate thisEvent = Next_ChangedEvent;
             if (thisEvent != null)
             {
                 thisEvent(value0);
             }
         }
 
-        private Operation_Delegate Operation_Delegate;
+        private Operation_Delegate OperationEvent;
         public virtual event Operation_Delegate Operation
         {
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            add { Operation_Delegate = (Operation_Delegate)System.Delegate.Combine(Operation_Delegate, value); }
+            add { OperationEvent = (Operation_Delegate)System.Delegate.Combine(OperationEvent, value); }
             [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.Synchronized)]
-            remove { Operation_Delegate = (Operation_Delegate)System.Delegate.Remove(Operation_Delegate, value); }
+            remove { OperationEvent = (Operation_Delegate)System.Delegate.Remove(OperationEvent, value); }
         }
 
 
         protected virtual void raise_Operation(Datum_Convert_Interface value0, Operation_Enum value1)
         {
-            Operation_Delegate thisEvent = Operation_Delegate;
+            Operation_Delegate thisEvent = OperationEvent;
             if (thisEvent != null)
             {
                 thisEvent(value0, value1);

@@ -18,12 +18,12 @@ namespace SellaLia
             }
             set
             {
-                bool flag = this.IsInRange(value, ref this.Last_Error_Message_Value);
-                if ((double)this.The_Next_Value == value && this.NextValid == flag)
+                bool valid = this.IsInRange(value, ref this.Last_Error_Message_Value);
+                if (this.The_Next_Value == value && this.NextValid == valid)
                     return;
                 this.The_Next_Value = value;
-                this.NextValid = flag;
-                this.raise_Next_Changed((Datum_Convert_Interface)this);
+                this.NextValid = valid;
+                this.raise_Next_Changed(this);
             }
         }
 
@@ -37,9 +37,9 @@ namespace SellaLia
             {
                 this.LastValid = this.IsInRange(value);
                 this.The_Last_Value = value;
-                if ((double)this.The_Next_Value == value)
+                if (this.The_Next_Value == value)
                     return;
-                this.raise_Next_Changed((Datum_Convert_Interface)this);
+                this.raise_Next_Changed(this);
             }
         }
 
@@ -197,48 +197,38 @@ namespace SellaLia
 
         public override bool IsInRange(double val)
         {
-            int changenum;
-            if (val <= Max_Value() && val >= Min_Value())
-                changenum = 1;
-            else
-                changenum = 0;
-            return changenum != 0;
+            return val <= Max_Value() && val >= Min_Value();
 
         }
 
         public override bool IsEqual(Datum_Convert_Interface Other)
         {
-            int changenum;
-            if (Address == Other.Address && this.Last_Value == ((DoubleDatum) Other).Last_Value && this.Next_Value == ((DoubleDatum) Other).Next_Value)
-                changenum = 1;
-            else
-                changenum = 0;
-            return changenum != 0;
+            return Address == Other.Address && this.Last_Value == ((DoubleDatum) Other).Last_Value && this.Next_Value == ((DoubleDatum) Other).Next_Value;
         }
 
         public override unsafe void Commit_postpone(bool* changed)
         {
             double temp = The_Next_Value;
             if (The_Last_Value == temp && LastValid == NextValid)
-                *(sbyte*)changed = (sbyte)0;
+                *changed = false;
             else
             {
                 The_Last_Value = temp;
                 LastValid = NextValid;
-                *(sbyte*)changed = (sbyte)1;
+                *changed = true;
             }
         }
 
         public override unsafe void Revert_postpone(bool* changed)
         {
             double temp = The_Last_Value;
-            if ((double)The_Next_Value == temp && NextValid == LastValid)
-                *(sbyte*)changed = (sbyte)0;
+            if (The_Next_Value == temp && NextValid == LastValid)
+                *changed = false;
             else
             {
                 The_Next_Value = temp;
                 NextValid = LastValid;
-                *(sbyte*)changed = (sbyte)1;
+                *changed = true;
             }
         }
     }

@@ -12,7 +12,7 @@ namespace SellaLia
       ReadDumpFileClass DumpFile;    // class to read dump file
       NVM_List[] multiNVM_Data;   // dump data is stored here
       StringBuilder sbErrors = new StringBuilder();   // keep track of any error msgs.
-      WriteMultiWriteColCSV ostdCSV_Valve;   // write CSV file object
+      WriteMultiWriteColCSV csvWriter;   // write CSV file object
 
       // open dump file for read
       DumpFile = ReadDumpFileClass.openDumpFile(sourcefilepath, ref version, ref Errortext);
@@ -24,10 +24,10 @@ namespace SellaLia
       // Since multi-valve format is all supported modes, just create that object.
       //  it will be left empty for any single valve formats but will still write
       //  single format to file.
-      ostdCSV_Valve = new WriteMultiWriteColCSV(destfilepath, DumpFile.Devices_Available);
+      csvWriter = new WriteMultiWriteColCSV(destfilepath, DumpFile.Devices_Available);
 
       // Open CSV file for write
-      if (!ostdCSV_Valve.open(ref Errortext))
+      if (!csvWriter.open(ref Errortext))
       {
         return false;
       }
@@ -59,8 +59,8 @@ namespace SellaLia
         Globals.commit_NVM(multiNVM_Data, true, ref changed);
 
         // write CSV data to file
-        ostdCSV_Valve.Comments = DumpFile.DateTimeCode;
-        if (!ostdCSV_Valve.write(multiNVM_Data, ref Errortext)) { return false; }
+        csvWriter.Comments = DumpFile.DateTimeCode;
+        if (!csvWriter.write(multiNVM_Data, ref Errortext)) { return false; }
         
       }
       else if (version == 2)
@@ -76,11 +76,11 @@ namespace SellaLia
           return false;
         }
 
-        ostdCSV_Valve.Comments = DumpFile.DateTimeCode;
+        csvWriter.Comments = DumpFile.DateTimeCode;
         // convert datums to device specific
         Globals.commit_NVM(multiNVM_Data, multiDevWriteEnArr, true, ref changed);
         // write to file
-        if (!ostdCSV_Valve.write(multiNVM_Data, multiDevWriteEnArr, ref Errortext)) 
+        if (!csvWriter.write(multiNVM_Data, multiDevWriteEnArr, ref Errortext)) 
         { return false; }
 
       }
@@ -242,19 +242,19 @@ namespace SellaLia
         Errortext = "check_array_bounds: NVM data subarrays are too large (2)";
         return false;
       }
-      bool[] map_device_ID_to_section_BOOLS = null;
-      if (!Globals.IDs_to_devices_available(map_device_ID_to_section, ref map_device_ID_to_section_BOOLS, ref Errortext))
+      bool[] devices_available = null;
+      if (!Globals.IDs_to_devices_available(map_device_ID_to_section, ref devices_available, ref Errortext))
       {
         // errortext set in function
         return false;
       }
-      return check_array_bounds(multiNVM_Data, ref subarray_length, map_device_ID_to_section_BOOLS, ref Errortext);
+      return check_array_bounds(multiNVM_Data, ref subarray_length, devices_available, ref Errortext);
     }
 
     public static Boolean check_array_bounds(NVM_List[] multiNVM_Data, ref uint subarray_length, Boolean[] map_device_available, ref string Errortext)
     {
       byte devcount;
-      NVM_List NVMarrt;
+      NVM_List NVM;
       int availnum;
       StringBuilder sbErrors = new StringBuilder();        
         
@@ -288,8 +288,8 @@ namespace SellaLia
           {
             if (map_device_available[devcount] == true)
             {
-              NVMarrt = multiNVM_Data[devcount];
-              if (NVMarrt == null)
+              NVM = multiNVM_Data[devcount];
+              if (NVM == null)
               {
                 sbErrors.AppendFormat("check_array_bounds: NVM data subarray at {0} is empty", devcount);
                 Errortext = sbErrors.ToString();
@@ -297,7 +297,7 @@ namespace SellaLia
               }
               if (subarray_length == 0)
               {
-                subarray_length = Convert.ToUInt32(NVMarrt.NVM_Datum_Array.GetLength(0));
+                subarray_length = Convert.ToUInt32(NVM.NVM_Datum_Array.GetLength(0));
               }
             }
             devcount++;
@@ -315,7 +315,7 @@ namespace SellaLia
     public static Boolean check_array_bounds(Datum_Convert_Interface[][] multiNVM_Data, ref uint subarray_length, ref string Errortext)
     {
       byte devcount;
-      Datum_Convert_Interface[] NVMarrt;
+      Datum_Convert_Interface[] datums;
 
       if ((multiNVM_Data == null) || (multiNVM_Data.GetLength(0) != 14))
       {
@@ -326,14 +326,14 @@ namespace SellaLia
       devcount = 0;
       do
       {
-        NVMarrt = multiNVM_Data[devcount];
-        if (NVMarrt != null)
+        datums = multiNVM_Data[devcount];
+        if (datums != null)
         {
           if (subarray_length == 0)
           {
-            subarray_length = Convert.ToUInt32(NVMarrt.GetLength(0));
+            subarray_length = Convert.ToUInt32(datums.GetLength(0));
           }
-          else if (subarray_length != NVMarrt.GetLength(0))
+          else if (subarray_length != datums.GetLength(0))
           {
             Errortext = "check_array_bounds: NVM data subarray is not the expected length";
             return false;

@@ -84,10 +84,10 @@ namespace SellaLia
             if (max_min_init_status == Max_Min_Init_Enum.None)
                 return true;
 
-            double int_max = toDouble(0);
-            double int_min = toDouble(UInt32.MaxValue);
+            double min_allowed = toDouble(0);
+            double max_allowed = toDouble(UInt32.MaxValue);
 
-            if (Max_Value() <= int_min && Min_Value() >= int_max && Max_Value() >= int_max && Min_Value() <= int_min && Max_Value() >= Min_Value())
+            if (Max_Value() <= max_allowed && Min_Value() >= min_allowed && Max_Value() >= min_allowed && Min_Value() <= max_allowed && Max_Value() >= Min_Value())
                 return true;
 
             return false;

@@ -47,11 +47,11 @@ namespace SellaLia
 
     /// <summary>
     /// This handler is assigned to each scheduler item; The
-    /// finishDownload handler is called once for each 
+    /// finishLoad handler is called once for each 
     /// valid scheduler item per start() call,
     /// as it is passed to the Tx_Scheduler.
     /// </summary>
-    protected void finishDownload(ISI_Finished Tx_Scheduler_Item, Finished_Reason_Enum reason)
+    protected void finishLoad(ISI_Finished Tx_Scheduler_Item, Finished_Reason_Enum reason)
     {   // this is always called, even w/ an error, so this is always "pumping the queue" for us
       byte valveid;
 
@@ -156,8 +156,8 @@ namespace SellaLia
           }
           if (NVM_Data != null)
           {
-            Boolean[] setme = writeEnabled[i];
-            if (setme != null && (multiNVM_Data[i].GetLength(0) != setme.GetLength(0)))
+            Boolean[] enabled = writeEnabled[i];
+            if (enabled != null && (multiNVM_Data[i].GetLength(0) != enabled.GetLength(0)))
             {
               Errortext = "MultiDevWriteEnArr is not same size (3)";
               return false;
@@ -214,11 +214,11 @@ namespace SellaLia
       }
       
       // Queue a sequence of tasks to the Tx Scheduler
-      for (byte idcount = 0; idcount < device_available.Length; idcount++)
+      for (byte device_id = 0; device_id < device_available.Length; device_id++)
       {
         Boolean[] writeEnabledArr;
 
-        if (device_available[idcount] == true)
+        if (device_available[device_id] == true)
         {
           TX_Scheduler_Item_Class TxItem;
         
@@ -226,15 +226,15 @@ namespace SellaLia
           // get the writeEnabled
           if (writeEnabled != null)
           {
-            writeEnabledArr = writeEnabled[idcount];
+            writeEnabledArr = writeEnabled[device_id];
           } else
           {
             writeEnabledArr = null;
           }
 
-          TxItem = new TX_Sched_Item_Download_to_Datum_Array_Class((ID_types_e)idcount, multiNVM_Data[idcount].NVM_Datum_Array, writeEnabledArr);
+          TxItem = new TX_Sched_Item_Download_to_Datum_Array_Class((ID_types_e)device_id, multiNVM_Data[device_id].NVM_Datum_Array, writeEnabledArr);
 
-          TxItem.Finished += new SI_Finished_Delegate(finishDownload);
+          TxItem.Finished += new SI_Finished_Delegate(finishLoad);
 
           TX_Sched_Item_Loads.Add(TxItem);
           COM_485.TX_Scheduler.Schedule_Item(TxItem);
@@ -250,11 +250,11 @@ namespace SellaLia
         return false;
       }
       // Queue a sequence of tasks to the Tx Scheduler
-      for (byte idcount = 0; idcount < device_available.Length; idcount++)
+      for (byte device_id = 0; device_id < device_available.Length; device_id++)
       {
         Boolean[] writeEnabledArr;
 
-        if (device_available[idcount] == true)
+        if (device_available[device_id] == true)
         {
           TX_Scheduler_Item_Class TxItem;
 
@@ -262,16 +262,16 @@ namespace SellaLia
           // get the writeEnabled
           if (writeEnabled != null)
           {
-            writeEnabledArr = writeEnabled[idcount];
+            writeEnabledArr = writeEnabled[device_id];
           }
           else
           {
             writeEnabledArr = null;
           }
 
-          TxItem = new TX_Sched_Item_Download_to_Datum_Array_Class((ID_types_e)idcount, multiNVM_Data[idcount], writeEnabledArr);
+          TxItem = new TX_Sched_Item_Download_to_Datum_Array_Class((ID_types_e)device_id, multiNVM_Data[device_id], writeEnabledArr);
 
-          TxItem.Finished += new SI_Finished_Delegate(finishDownload);
+          TxItem.Finished += new SI_Finished_Delegate(finishLoad);
 
           TX_Sched_Item_Loads.Add(TxItem);
           COM_485.TX_Scheduler.Schedule_Item(TxItem);
@@ -317,10 +317,10 @@ namespace SellaLia
         return false;
       }
       // Queue a sequence of tasks to the Tx Scheduler
-      for (byte idcount = 0; idcount < device_available.Length; idcount++)
+      for (byte device_id = 0; device_id < device_available.Length; device_id++)
       {
 
-        if (device_available[idcount])
+        if (device_available[device_id])
         {
           TX_Scheduler_Item_Class TxItem;
           Boolean[] writeEnabledArr;
@@ -328,7 +328,7 @@ namespace SellaLia
           // get the writeEnabled
           if (writeEnabled != null)
           {
-            writeEnabledArr = writeEnabled[idcount];
+            writeEnabledArr = writeEnabled[device_id];
 
             Boolean anywriteenabled = false;
             for (int i = 0; i < writeEnabledArr.Length; i++)
@@ -350,9 +350,9 @@ namespace SellaLia
             writeEnabledArr = null;
           }
 
-          TxItem = new TX_Sched_Item_Upload_Datum_Array_Class((ID_types_e)idcount, multiNVM_Data[idcount].NVM_Datum_Array, writeEnabledArr);
+          TxItem = new TX_Sched_Item_Upload_Datum_Array_Class((ID_types_e)device_id, multiNVM_Data[device_id].NVM_Datum_Array, writeEnabledArr);
 
-          TxItem.Finished += new SI_Finished_Delegate(finishDownload);
+          TxItem.Finished += new SI_Finished_Delegate(finishLoad);
 
           TX_Sched_Item_Loads.Add(TxItem);
           COM_485.TX_Scheduler.Schedule_Item(TxItem);
@@ -375,10 +375,10 @@ namespace SellaLia
         return false;
       }
       // Queue a sequence of tasks to the Tx Scheduler
-      for (byte idcount = 0; idcount < device_available.Length; idcount++)
+      for (byte device_id = 0; device_id < device_available.Length; device_id++)
       {
 
-        if (device_available[idcount])
+        if (device_available[device_id])
         {
           TX_Scheduler_Item_Class TxItem;
           Boolean[] writeEnabledArr;
@@ -386,7 +386,7 @@ namespace SellaLia
           // get the writeEnabled
           if (writeEnabled != null)
           {
-            writeEnabledArr = writeEnabled[idcount];
+            writeEnabledArr = writeEnabled[device_id];
 
             Boolean anywriteenabled = false;
             for (int i = 0; i < writeEnabledArr.Length; i++)
@@ -408,9 +408,9 @@ namespace SellaLia
             writeEnabledArr = null;
           }
 
-          TxItem = new TX_Sched_Item_Upload_Datum_Array_Class((ID_types_e)idcount, multiNVM_Data[idcount], writeEnabledArr);
+          TxItem = new TX_Sched_Item_Upload_Datum_Array_Class((ID_types_e)device_id, multiNVM_Data[device_id], writeEnabledArr);
 
-          TxItem.Finished += new SI_Finished_Delegate(finishDownload);
+          TxItem.Finished += new SI_Finished_Delegate(finishLoad);
 
           TX_Sched_Item_Loads.Add(TxItem);
           COM_485.TX_Scheduler.Schedule_Item(TxItem);

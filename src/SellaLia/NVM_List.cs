@@ -78,9 +78,9 @@ namespace SellaLia {
 
                 bool found = false;
 
-            Datum_Convert_Interface[] Array = this.NVM_Datum_Array;
-            for (int k = 0; k < Array.Length; k++) {
-                Datum_Convert_Interface item = Array[k];
+            Datum_Convert_Interface[] datums = this.NVM_Datum_Array;
+            for (int k = 0; k < datums.Length; k++) {
+                Datum_Convert_Interface item = datums[k];
                 if (Names[i].Equals(item.Name)) { found = true; Items.Add(item); break; }
             }
 

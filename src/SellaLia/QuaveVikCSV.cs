@@ -229,7 +229,7 @@ namespace SellaLia
 		public override bool open(ref String Errortext)
         {
 
-            System.Text.StringBuilder stringBuilder1 = new System.Text.StringBuilder();
+            System.Text.StringBuilder sb = new System.Text.StringBuilder();
             
 			try
 			{
@@ -237,15 +237,15 @@ namespace SellaLia
 			}
 			catch (System.IO.IOException ioEx)
 			{
-				stringBuilder1.AppendFormat("Cannot open file \"{0}\" for reading.  Exception: {1}", this.filepath, ioEx.Message);
-				Errortext = stringBuilder1.ToString();
+				sb.AppendFormat("Cannot open file \"{0}\" for reading.  Exception: {1}", this.filepath, ioEx.Message);
+				Errortext = sb.ToString();
 				this.theCSVformat = CSVformatEnum.Undefined;
 				return false;
 			}
 			catch (Exception ex)
 			{
-				stringBuilder1.AppendFormat("Cannot open file \"{0}\" for reading.  Exception: {1}", this.filepath, ex.ToString());
-				Errortext = stringBuilder1.ToString();
+				sb.AppendFormat("Cannot open file \"{0}\" for reading.  Exception: {1}", this.filepath, ex.ToString());
+				Errortext = sb.ToString();
 				this.theCSVformat = CSVformatEnum.Undefined;
                 return false;
 			}
@@ -253,8 +253,8 @@ namespace SellaLia
 
 			if (!this.read_filever(this.reader))
 			{
-				stringBuilder1.AppendFormat("File \"{0}\": could not identify file version (1)", filepath);
-				Errortext = stringBuilder1.ToString();
+				sb.AppendFormat("File \"{0}\": could not identify file version (1)", filepath);
+				Errortext = sb.ToString();
 				this.theCSVformat = CSVformatEnum.Undefined;
 				this.reader.Close();
 				return false;
@@ -262,8 +262,8 @@ namespace SellaLia
 
             if ((this.EEPROMversion == 0) || (this.EEPROMversion > 2))
             {
-                stringBuilder1.AppendFormat("File \"{0}\": could not identify file version (2)", filepath);
-                Errortext = stringBuilder1.ToString();
+                sb.AppendFormat("File \"{0}\": could not identify file version (2)", filepath);
+                Errortext = sb.ToString();
                 this.theCSVformat = CSVformatEnum.Undefined;
                 this.reader.Close();
                 return false;
@@ -289,8 +289,8 @@ namespace SellaLia
             if (!header_found)
             {
                 //no header line found - this is an empty file
-                stringBuilder1.AppendFormat("File \"{0}\" is empty", filepath);
-                Errortext = stringBuilder1.ToString();
+                sb.AppendFormat("File \"{0}\" is empty", filepath);
+                Errortext = sb.ToString();
                 this.theCSVformat = CSVformatEnum.Undefined;
                 this.reader.Close();
                 return false;
@@ -316,8 +316,8 @@ namespace SellaLia
                         }
                     }
 
-                    stringBuilder1.AppendFormat("File \"{0}\": format not recognized, {1}", filepath, Errortext);
-                    Errortext = stringBuilder1.ToString();
+                    sb.AppendFormat("File \"{0}\": format not recognized, {1}", filepath, Errortext);
+                    Errortext = sb.ToString();
                     this.theCSVformat = CSVformatEnum.Undefined;
                     this.reader.Close();
                     return false;
@@ -330,15 +330,15 @@ namespace SellaLia
                     }
                     else
                     {
-                        stringBuilder1.AppendFormat("File \"{0}\": could not identify file version (3)", filepath);
-                        Errortext = stringBuilder1.ToString();
+                        sb.AppendFormat("File \"{0}\": could not identify file version (3)", filepath);
+                        Errortext = sb.ToString();
                         this.theCSVformat = CSVformatEnum.Undefined;
                         this.reader.Close();
                         return false;
                     }
                 default:
-                    stringBuilder1.AppendFormat("File \"{0}\": could not identify file version (3)", filepath);
-                    Errortext = stringBuilder1.ToString();
+                    sb.AppendFormat("File \"{0}\": could not identify file version (3)", filepath);
+                    Errortext = sb.ToString();
                     this.theCSVformat = CSVformatEnum.Undefined;
                     this.reader.Close();
                     return false;
@@ -386,7 +386,7 @@ namespace SellaLia
 		[return: System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.U1)]
 		public bool readSingle(NVM_List NVM, ref bool[] writableArr, ref String Errortext, ref String Warningtext, ref bool changed)
         {
-            bool write_to_NVM_Failed;
+            bool reverted;
 			singlevCSV_LP theLP;
             switch (theCSVformat)
             {
@@ -426,8 +426,8 @@ namespace SellaLia
                 return true;
 
             //we had an error with at least one field - revert to the original values
-            write_to_NVM_Failed = false;
-            DumpRoutines.revert_NVM(NVM, writableArr, false, ref write_to_NVM_Failed);
+            reverted = false;
+            DumpRoutines.revert_NVM(NVM, writableArr, false, ref reverted);
             return false;
 
         }
@@ -469,7 +469,7 @@ namespace SellaLia
 		public bool readMulti(NVM_List[] multiNVM_Data, ref bool[][] multiWritableArr, ref String Errortext, ref String Warningtext, ref bool changed)
         {
             multiplevCSV_LP theLP;
-			bool fail;
+			bool reverted;
 			UInt32 subarray_length = 0;
 
 			//allow some devices in multiNVM_data to be null.
@@ -507,8 +507,8 @@ namespace SellaLia
 
                 //we had an error with at least one field - revert to the original values
 
-                fail = false;
-                DumpRoutines.revert_NVM(multiNVM_Data, multiWritableArr, false, ref fail);
+                reverted = false;
+                DumpRoutines.revert_NVM(multiNVM_Data, multiWritableArr, false, ref reverted);
 
                 return false;
             }
@@ -1126,10 +1126,10 @@ namespace SellaLia
                     return null;
                 }
 
-                byte fileversion_fdc = (byte)fh.ReadByte();
-                uint fileversion_local = (uint)fileversion_fdc >> 4;
+                byte version_and_count = (byte)fh.ReadByte();
+                uint fileversion_local = (uint)version_and_count >> 4;
                 fileversion = fileversion_local;
-                byte device_count = (byte)(fileversion_fdc & ((uint)0x0F));
+                byte device_count = (byte)(version_and_count & ((uint)0x0F));
 
                 ReadDumpFile_v1Class f1 = null;
                 ReadDumpFile_v2Class f2 = null;
