@@ -7,7 +7,7 @@ using System.Runtime.InteropServices;
 namespace SellaLia
 {
     /// <summary>
-    /// Machinery common to all Datum types.
+    /// Machinery common to the Int16 datum types.
     /// It is not intended to be used directly, create an instance of a derived type.
     /// </summary> 
     public abstract partial class DatumBase_Int16 : Datum_Convert_Interface

@@ -9,7 +9,7 @@ namespace SellaLia
     {
         unsafe protected info_u* info;
 
-        public unsafe Test_Suite_State_Enum SupportedFormat
+        public unsafe Test_Suite_State_Enum State
         {
             get
             {

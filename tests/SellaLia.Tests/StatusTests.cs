@@ -123,7 +123,7 @@ public class StatusTests
     public void Test_suite_info_reads_state_and_last_failed_test()
     {
         var info = new Test_Suite_Info_Class(0x0502);
-        Assert.Equal(Test_Suite_State_Enum.All_Passed, info.SupportedFormat);
+        Assert.Equal(Test_Suite_State_Enum.All_Passed, info.State);
         Assert.Equal(5, info.Last_test_failed);
         Assert.False(info.All_tests_passed);
         Assert.Equal(2, info.TestSuiteNo_Complete);
