@@ -5,7 +5,7 @@ Public Module Common_App
         MessageBox.Show(e.Exception.Message, Application.ProductName & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 
-    Public Sub UnhandledException(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
+    Public Sub UnhandledException_Handler(ByVal sender As Object, ByVal e As UnhandledExceptionEventArgs)
         MessageBox.Show(DirectCast(e.ExceptionObject, Exception).Message, Application.ProductName & " error", MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Sub
 

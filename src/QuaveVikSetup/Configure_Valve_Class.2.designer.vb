@@ -48,7 +48,7 @@ Partial Class Configure_Valve_Class
     Friend WithEvents tpcMain As System.Windows.Forms.TabControl
     Friend WithEvents gbRetFromDump As System.Windows.Forms.GroupBox
     Friend WithEvents gbDirection As System.Windows.Forms.GroupBox
-    Friend WithEvents gbHeightPresetss As System.Windows.Forms.GroupBox
+    Friend WithEvents gbHeightPresets As System.Windows.Forms.GroupBox
     Friend WithEvents gbStandardRideHeight As System.Windows.Forms.GroupBox
     Friend WithEvents btnStoreStandardRideHeight As System.Windows.Forms.Button
     Friend WithEvents gbRaisedHeight As System.Windows.Forms.GroupBox

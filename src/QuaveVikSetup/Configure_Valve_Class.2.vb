@@ -29,7 +29,7 @@ Partial Public Class Configure_Valve_Class
 
         Device_ID = Device_ID2
 
-        SI_Continuous = New TX_Sched_Item_Send_Continuous_Class(New SV_Empty_Protocol_Message(Device_ID, CType(4, Protocol_Option_Bits_e)))
+        SI_Continuous = New TX_Sched_Item_Send_Continuous_Class(New SV_Empty_Protocol_Message(Device_ID, Protocol_Option_Bits_e.Send_All_Ready))
         SI_Continuous.Ignore = True
 
         NVM_Init()
@@ -42,7 +42,7 @@ Partial Public Class Configure_Valve_Class
             TXSI_EnableRet2RH_Upload = New TX_Sched_Item_Upload_Datum_Array_Class(Device_ID, New Datum_Convert_Interface() {EnableRet2RH})
 
 
-            AddHandler TXSI_EnableRet2RH_Upload.Finished, AddressOf btnSet_finished_invoke
+            AddHandler TXSI_EnableRet2RH_Upload.Finished, AddressOf Upload_Finished_Invoke
 
             Mode_Override_Init(Device_ID)
         Else
@@ -59,8 +59,7 @@ Partial Public Class Configure_Valve_Class
             lblEnableRet2RH_Details.Text = In_Section_TXT
             ttConfigure_Valve.SetToolTip(gbCabControl, Main_TXT)
 
-            Dim LightGray As Color = Color.LightGray
-            lblEnableRet2RH_Details.ForeColor = LightGray
+            lblEnableRet2RH_Details.ForeColor = Color.LightGray
 
         End If
         TXSI_Angle_Direction_Upload = New TX_Sched_Item_Upload_Datum_Array_Class(Device_ID, New Datum_Convert_Interface() {Angle_Direction})
@@ -68,10 +67,10 @@ Partial Public Class Configure_Valve_Class
         TXSI_RaisedHeight_Upload = New TX_Sched_Item_Upload_Datum_Array_Class(Device_ID, New Datum_Convert_Interface() {Raised_Height_Rel})
         TXSI_StandardRideHeight_Upload = New TX_Sched_Item_Upload_Datum_Array_Class(Device_ID, All_Ride_Heights_Rel)
 
-        AddHandler TXSI_Angle_Direction_Upload.Finished, AddressOf btnSet_finished_invoke
-        AddHandler TXSI_LoweredHeight_Upload.Finished, AddressOf btnSet_finished_invoke
-        AddHandler TXSI_RaisedHeight_Upload.Finished, AddressOf btnSet_finished_invoke
-        AddHandler TXSI_StandardRideHeight_Upload.Finished, AddressOf btnSet_finished_invoke
+        AddHandler TXSI_Angle_Direction_Upload.Finished, AddressOf Upload_Finished_Invoke
+        AddHandler TXSI_LoweredHeight_Upload.Finished, AddressOf Upload_Finished_Invoke
+        AddHandler TXSI_RaisedHeight_Upload.Finished, AddressOf Upload_Finished_Invoke
+        AddHandler TXSI_StandardRideHeight_Upload.Finished, AddressOf Upload_Finished_Invoke
 
         ' Raised height bounds follow the ride height, using the pending value when valid and
         ' otherwise the stored one. The minimum is 5 above it and the maximum is
@@ -345,10 +344,10 @@ Partial Public Class Configure_Valve_Class
 
     Protected Sub rbAngle_Direction_C_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles rbAngle_Direction_C.CheckedChanged
         If rbAngle_Direction_C.Checked Then
-            ' rbAngle_Direction_C checked maps to 0; any other state maps to 1.
-            Angle_Direction.Next_Value = 0
+            ' rbAngle_Direction_C checked maps to Clockwise; any other state maps to Counter_Clockwise.
+            Angle_Direction.Next_Value = Raise_Direction_Enum.Clockwise
         Else
-            Angle_Direction.Next_Value = 1
+            Angle_Direction.Next_Value = Raise_Direction_Enum.Counter_Clockwise
         End If
     End Sub
 
@@ -369,7 +368,7 @@ Partial Public Class Configure_Valve_Class
         End If
     End Sub
 
-    Protected Sub cbEnableRet2RH_CheckedChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbEnableRet2RH.CheckStateChanged
+    Protected Sub cbEnableRet2RH_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cbEnableRet2RH.CheckStateChanged
         EnableRet2RH.Next_Value = cbEnableRet2RH.Checked
     End Sub
 

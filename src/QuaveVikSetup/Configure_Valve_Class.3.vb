@@ -3,14 +3,14 @@ Imports SellaLia
 
 Partial Public Class Configure_Valve_Class
     Inherits System.Windows.Forms.Form
-#Region "członkowie"
+#Region "Settings"
     Private Sub Bool_Settings_Next_Changed_Invoke(ByVal datum As Datum_Convert_Interface) Handles Angle_Direction.Next_Changed, EnableRet2RH.Next_Changed
         ' Before the form has been shown there is no window handle for BeginInvoke, so the
         ' callback runs directly on the calling thread.
         If Has_Shown Then
             ' Static, so the delegate is built once and reused on every call.
-            Static d As New Next_Changed_Delegate(AddressOf Bool_Settings_Next_Changed_CB)
-            Me.BeginInvoke(d, New Object() {datum})
+            Static bool_next_changed_del As New Next_Changed_Delegate(AddressOf Bool_Settings_Next_Changed_CB)
+            Me.BeginInvoke(bool_next_changed_del, New Object() {datum})
         Else
             Bool_Settings_Next_Changed_CB(datum)
         End If
@@ -23,16 +23,16 @@ Partial Public Class Configure_Valve_Class
                     ' No upload is scheduled when the upload item has not been created.
                     If IsNothing(TXSI_EnableRet2RH_Upload) = False Then
                         ' The checkbox stays disabled while the upload is in flight.
-                        ' btnSet_finished re-enables it on both success and failure.
+                        ' Upload_Finished re-enables it on both success and failure.
                         CbEnableRet2RH.Enabled = False  'will be enabled again when finished
                         COM_Manager.TX_Scheduler.Schedule_Item(TXSI_EnableRet2RH_Upload)
                     End If
                 End If
             Case datum Is Angle_Direction
-                ' A Next_Value of 0 checks rbAngle_Direction_C and 1 checks rbAngle_Direction_CC.
-                ' Any other value leaves both unchecked.
-                rbAngle_Direction_C.Checked = Angle_Direction.Next_Value = 0
-                rbAngle_Direction_CC.Checked = Angle_Direction.Next_Value = 1
+                ' A Next_Value of Clockwise checks rbAngle_Direction_C and Counter_Clockwise checks
+                ' rbAngle_Direction_CC. Any other value leaves both unchecked.
+                rbAngle_Direction_C.Checked = Angle_Direction.Next_Value = Raise_Direction_Enum.Clockwise
+                rbAngle_Direction_CC.Checked = Angle_Direction.Next_Value = Raise_Direction_Enum.Counter_Clockwise
                 ' The direction is not uploaded here. It waits until the user presses
                 ' btnStoreDirection.
                 If Angle_Direction.DidChange Then
@@ -46,8 +46,8 @@ Partial Public Class Configure_Valve_Class
         Select Case type
             Case Operation_Enum.Receive
                 If Has_Shown Then
-                    Static d As New MethodInvoker(AddressOf EnableRet2RH_Operation_CB)
-                    Me.BeginInvoke(d)
+                    Static ret2rh_operation_del As New MethodInvoker(AddressOf EnableRet2RH_Operation_CB)
+                    Me.BeginInvoke(ret2rh_operation_del)
                 Else
                     EnableRet2RH_Operation_CB()
                 End If
@@ -90,15 +90,14 @@ Partial Public Class Configure_Valve_Class
         tbx.Modified = False    'Flag to process modified text - set false to prevent recursion
     End Sub
     Protected Function Height_Delta_Acceptable(ByVal Height_Setting As SWord_F_Datum) As Boolean
-        Const threshold As Double = 2.0
         Dim delta As Double
         ' The prompt appears only when the change is strictly greater than 2.0; for example, last
         ' 10.0 and next 12.5 give a delta of 2.5 and ask, while a delta of exactly 2.0 passes. The
         ' function returns False only when the user answers No.
         delta = System.Math.Abs(Height_Setting.Next_Value - Height_Setting.Last_Value)
-        If delta > threshold Then
+        If delta > DEGREE_DELTA_WARNING Then
             Dim Changes As String = """" & Height_Setting.Name & """"
-            If MessageBox.Show("The following settings have changed more than " & threshold.ToString & " degrees:" & ControlChars.NewLine & ControlChars.Tab & Changes _
+            If MessageBox.Show("The following settings have changed more than " & DEGREE_DELTA_WARNING.ToString & " degrees:" & ControlChars.NewLine & ControlChars.Tab & Changes _
             & ControlChars.NewLine & "Proceed to update?", _
             "Large change in Height Settings", _
             MessageBoxButtons.YesNo, _
@@ -108,11 +107,11 @@ Partial Public Class Configure_Valve_Class
         End If
         Return True
     End Function
-    Protected Sub btnSet_finished_invoke(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
-        Static d As New SI_Finished_Delegate(AddressOf btnSet_finished)
-        Me.BeginInvoke(d, New Object() {item, reason})
+    Protected Sub Upload_Finished_Invoke(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
+        Static upload_finished_del As New SI_Finished_Delegate(AddressOf Upload_Finished)
+        Me.BeginInvoke(upload_finished_del, New Object() {item, reason})
     End Sub
-    Protected Sub btnSet_finished(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
+    Protected Sub Upload_Finished(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
         ' The item must be a TX_Sched_Item_Upload_Datum_Array_Class, otherwise CType throws.
         With CType(item, TX_Sched_Item_Upload_Datum_Array_Class)
             ' A device-side error and a scheduler failure are both treated as a failed upload and
@@ -173,7 +172,7 @@ Partial Public Class Configure_Valve_Class
                     Case sender Is tbxLoweredHeight
                         If Lowered_Height_Abs.IsNextValid Then
                             If btnStoreLoweredHeight.Enabled Then
-                                btnStoreLoweredHeightLimit_Click(sender, Nothing)
+                                btnStoreLoweredHeight_Click(sender, Nothing)
                             End If
                         End If
                 End Select
@@ -221,7 +220,7 @@ Partial Public Class Configure_Valve_Class
             tbxRaisedHeight.Text = Raised_Height_Abs.ToString
         End If
     End Sub
-    Protected Sub btnStoreLoweredHeightLimit_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStoreLoweredHeight.Click
+    Protected Sub btnStoreLoweredHeight_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStoreLoweredHeight.Click
         If Height_Delta_Acceptable(Lowered_Height_Abs) Then
             Lowered_Height_Abs.Commit()
             COM_Manager.TX_Scheduler.Schedule_Item(TXSI_LoweredHeight_Upload)
@@ -263,8 +262,8 @@ Partial Public Class Configure_Valve_Class
     End Sub
     Protected Sub Heights_Next_Changed_Invoke(ByVal datum As Datum_Convert_Interface) Handles Standard_RH.Next_Changed, Raised_Height_Abs.Next_Changed, Lowered_Height_Abs.Next_Changed
         If Has_Shown Then
-            Static d As New Next_Changed_Delegate(AddressOf Heights_Next_Changed_CB)
-            Me.BeginInvoke(d, New Object() {datum})
+            Static heights_next_changed_del As New Next_Changed_Delegate(AddressOf Heights_Next_Changed_CB)
+            Me.BeginInvoke(heights_next_changed_del, New Object() {datum})
         Else
             Heights_Next_Changed_CB(datum)
         End If
@@ -282,12 +281,12 @@ Partial Public Class Configure_Valve_Class
         End Select
     End Sub
     Private Sub Heights_Operation_Invoke(ByVal datum As Datum_Convert_Interface, ByVal op As Operation_Enum) Handles Standard_RH.Operation, Raised_Height_Rel.Operation, Lowered_Height_Rel.Operation, Raised_Height_Abs.Operation, Lowered_Height_Abs.Operation
-        If IsNothing(Heights_Op_Invoke) = False Then
+        If IsNothing(Heights_Op_Result) = False Then
             ' Setting one height raises Operation on its partner (absolute and relative), so wait
             ' for the previously queued GUI update to finish before recomputing values here. On the
             ' UI thread the update is only queued behind: Mono's EndInvoke would wait forever there.
-            If Heights_Op_Invoke.IsCompleted = False AndAlso InvokeRequired Then    'prevent reentrace: Heights interact (pairwise) when setting them, due to the relative/absolute relationship.
-                EndInvoke(Heights_Op_Invoke)
+            If Heights_Op_Result.IsCompleted = False AndAlso InvokeRequired Then    'prevent reentrace: Heights interact (pairwise) when setting them, due to the relative/absolute relationship.
+                EndInvoke(Heights_Op_Result)
             End If
         End If
         Select Case True
@@ -312,9 +311,9 @@ Partial Public Class Configure_Valve_Class
         End Select
 
         If Has_Shown Then
-            Static d As New Operation_Delegate(AddressOf Heights_Operation_CB)
+            Static heights_operation_del As New Operation_Delegate(AddressOf Heights_Operation_CB)
             'make sure result goes into callback queue (req from non-UI thread)
-            Heights_Op_Invoke = Me.BeginInvoke(d, New Object() {datum, op})
+            Heights_Op_Result = Me.BeginInvoke(heights_operation_del, New Object() {datum, op})
         Else
             Heights_Operation_CB(datum, op)
         End If
@@ -370,14 +369,14 @@ Partial Public Class Configure_Valve_Class
             tbxLoweredHeight.Enabled = False
         End If
     End Sub
-    Public Sub Override_Button_Enable_Disable(ByVal Enable As Boolean)
+    Public Sub Override_Button_Show_Hide(ByVal Enable As Boolean)
         If Enable Then
             rbCabControlOverride.Visible = True
         Else
             rbCabControlOverride.Visible = False
         End If
     End Sub
-    Public Sub Return_2_RH_CB_Enable_Disable(ByVal Enable As Boolean)
+    Public Sub Return_2_RH_CB_Show_Hide(ByVal Enable As Boolean)
         If Enable Then
             cbEnableRet2RH.Visible = True
         Else

@@ -233,11 +233,11 @@ Partial Public Class Configure_Valve_Class
 
     If IsNothing(Monitor_Process_Packet_Result) OrElse Monitor_Process_Packet_Result.IsCompleted = True Then
 
-      Static mmp1 As New Window_Control_Routines.Process_Packet_Compare_Delegate(AddressOf Update_Display)
+      Static update_display_del As New Window_Control_Routines.Process_Packet_Compare_Delegate(AddressOf Update_Display)
 
       ' A packet is dropped if the previous update has not finished. Last_PP_Message is read here,
       ' on the calling thread, as the previous message.
-      Monitor_Process_Packet_Result = BeginInvoke(mmp1, DirectCast(Message, SV_Process_Packet_Message), Last_PP_Message)
+      Monitor_Process_Packet_Result = BeginInvoke(update_display_del, DirectCast(Message, SV_Process_Packet_Message), Last_PP_Message)
 
     End If
 
@@ -270,7 +270,7 @@ Partial Public Class Configure_Valve_Class
       Last_PP_Message = New SV_Process_Packet_Message(Next_Message)
     Else
       'copy messages
-      CType(Last_PP_Message, SV_Message).Copy_Packet_From(Next_Message)
+      Last_PP_Message.Copy_Packet_From(Next_Message)
 
     End If
 
@@ -343,7 +343,7 @@ Partial Public Class Configure_Valve_Class
 
       Dim new_size As Size
 
-      new_size.Width = Me.ClientSize.Width - CType(pnlMonitor, Control).Width
+      new_size.Width = Me.ClientSize.Width - pnlMonitor.Width
       new_size.Height = Me.ClientSize.Height - Me.StatusStrip1.Height
 
       With tpcMain_Minimum_Size
@@ -625,9 +625,9 @@ Mode_Override_Exit:
 
     ' The delegate is created once. Unlike Update_Display_Invoke, every packet is queued here, so
     ' no state step is skipped.
-    Static mmp2 As New Window_Control_Routines.Process_Packet_Monitor_Delegate(AddressOf Manage_Mode_Override)
+    Static manage_override_del As New Window_Control_Routines.Process_Packet_Monitor_Delegate(AddressOf Manage_Mode_Override)
 
-    BeginInvoke(mmp2, DirectCast(Message, SV_Process_Packet_Message))
+    BeginInvoke(manage_override_del, DirectCast(Message, SV_Process_Packet_Message))
 
   End Sub
 
@@ -644,8 +644,8 @@ Mode_Override_Exit:
 
     With Next_Message
 
-      ' Override is only offered while Speed_State is valid and equals 16.
-      can_mode_override = .Speed_State.valid = True AndAlso .Speed_State.Value = 16
+      ' Override is only offered while Speed_State is valid and stopped.
+      can_mode_override = .Speed_State.valid = True AndAlso .Speed_State.Value = speed_state_e.stopped
 
       Select Case cab_control_mode
 

@@ -17,36 +17,36 @@ Partial Public Class Configure_Valve_Class
         AddHandler NVM_Version_SI.Finished, AddressOf NVM_Version_SI_Finished
         AddHandler NVM_SI.Finished, AddressOf NVM_SI_Finished
 
-        Configure_Status = 0
+        Configure_Status = Configure_Valve_Enum.Configure_Valve_New
     End Sub
 
     Public Function check_and_set_Found() As Boolean
-        ' Atomically moves 0 to 1. Only the caller that made the change gets True, and later calls
-        ' get False until the status returns to 0.
-        Return (0 = Interlocked.CompareExchange(Configure_Status, 1, 0))
+        ' Atomically moves New to Found. Only the caller that made the change gets True, and later calls
+        ' get False until the status returns to New.
+        Return (Configure_Valve_Enum.Configure_Valve_New = Interlocked.CompareExchange(Configure_Status, Configure_Valve_Enum.Configure_Valve_Found, Configure_Valve_Enum.Configure_Valve_New))
     End Function
 
     Public Sub NVM_Download(ByVal Watcher_Obj As TXSI_Watcher_Class)
-        If (1 = Configure_Status) Then
+        If (Configure_Valve_Enum.Configure_Valve_Found = Configure_Status) Then
             ' Both items are registered with the watcher before the first one is scheduled.
             Watcher_Obj.Add({NVM_Version_SI, NVM_SI})
-            Configure_Status = 2
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_Check_NVM
             COM_Manager.TX_Scheduler.Schedule_Item(NVM_Version_SI)
         End If
     End Sub
 
     Public Sub NVM_Download()
-        If (1 = Configure_Status) Then
-            Configure_Status = 2
+        If (Configure_Valve_Enum.Configure_Valve_Found = Configure_Status) Then
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_Check_NVM
             COM_Manager.TX_Scheduler.Schedule_Item(NVM_Version_SI)
         End If
     End Sub
 
     Public Sub NVM_Version_SI_Finished(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
         If Not (Finished_Reason_Enum.Completed = reason) Then
-            ' Any reason other than Completed returns to 0 so that check_and_set_Found can claim
+            ' Any reason other than Completed returns to New so that check_and_set_Found can claim
             ' the device again.
-            Configure_Status = 0
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_New
             Exit Sub
         End If
 
@@ -54,31 +54,31 @@ Partial Public Class Configure_Valve_Class
 
         ' Allocate gives Nothing for a version it has no layout for.
         If (IsNothing(NVM)) Then
-            Configure_Status = 0
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_New
             Exit Sub
         End If
 
         ' NVM_Finalize throws when a required name is missing, so the data download is only
-        ' scheduled once every name has resolved; otherwise the status returns to 0 as above.
+        ' scheduled once every name has resolved; otherwise the status returns to New as above.
         Try
             NVM_Finalize()
         Catch ex As ApplicationException
-            Configure_Status = 0
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_New
             Exit Sub
         End Try
 
         NVM_SI.Set_Array(Device_ID, NVM.NVM_Datum_Array)
-        Configure_Status = 3
+        Configure_Status = Configure_Valve_Enum.Configure_Valve_Download_NVM
         COM_Manager.TX_Scheduler.Schedule_Item(NVM_SI)
     End Sub
 
     Public Sub NVM_SI_Finished(ByVal item As ISI_Finished, ByVal reason As Finished_Reason_Enum)
         If (Not (Finished_Reason_Enum.Completed = reason)) Then
-            Configure_Status = 0
+            Configure_Status = Configure_Valve_Enum.Configure_Valve_New
             Exit Sub
         End If
 
-        Configure_Status = 4
+        Configure_Status = Configure_Valve_Enum.Configure_Valve_GUI_Init
 
         Finish_Init()
     End Sub
@@ -88,27 +88,25 @@ Partial Public Class Configure_Valve_Class
 #Region "Title with Device Name"
     Protected Sub Found_Device_CB(ByVal Other_Device_ID As ID_types_e, ByVal found As Boolean)
         If (found) Then
-            ' The title is only changed at status 5. Other found callbacks are ignored.
-            If (5 = Configure_Status) Then
-                Static ReleaseHandler As MethodInvoker = AddressOf Update_Title
+            ' The title is only changed at Complete. Other found callbacks are ignored.
+            If (Configure_Valve_Enum.Configure_Valve_Complete = Configure_Status) Then
+                Static update_title_del As MethodInvoker = AddressOf Update_Title
 
                 ' BeginInvoke runs Update_Title on the form's thread, since Text must be set
                 ' there. The Static delegate is created once and reused.
-                BeginInvoke(ReleaseHandler)
+                BeginInvoke(update_title_del)
             End If
         Else
             ' Losing some other device leaves this form's status unchanged.
             If (Other_Device_ID = Device_ID) Then
-                Configure_Status = 0
+                Configure_Status = Configure_Valve_Enum.Configure_Valve_New
             End If
         End If
     End Sub
 
 
     Protected Sub Update_Title()
-        Dim Title As String = "Configure QuaveVik " + Datatypes.ID_Name_Text(Device_ID, COM_Manager.COM.All_Devices_Found)
-
-        Text = Title
+        Text = "Configure QuaveVik " + Datatypes.ID_Name_Text(Device_ID, COM_Manager.COM.All_Devices_Found)
     End Sub
 
 #End Region
@@ -137,7 +135,7 @@ Partial Public Class Configure_Valve_Class
             ' Indexes follow the order of the names passed to Find.
             Dump_Spd_Limit = temp_list(0)
             Serial_Number = temp_list(1)
-            Mfg_Week_Line = temp_list(2)
+            Mfg_Week_Year = temp_list(2)
             Board_Lot = temp_list(3)
             Board_PN = temp_list(4)
 
@@ -174,7 +172,7 @@ Partial Public Class Configure_Valve_Class
             ' WritableData holds only 4 entries.
             Dump_Spd_Limit = Nothing
             Serial_Number = temp_list(0)
-            Mfg_Week_Line = temp_list(1)
+            Mfg_Week_Year = temp_list(1)
             Board_Lot = temp_list(2)
             Board_PN = temp_list(3)
 

@@ -61,7 +61,7 @@ Partial Class Configure_Valve_Class
         Me.rbMoveToLowered = New System.Windows.Forms.RadioButton
         Me.rbMoveToStandard = New System.Windows.Forms.RadioButton
         Me.rbMoveToRaised = New System.Windows.Forms.RadioButton
-        Me.gbHeightPresetss = New System.Windows.Forms.GroupBox
+        Me.gbHeightPresets = New System.Windows.Forms.GroupBox
         Me.Label5 = New System.Windows.Forms.Label
         Me.gbLoweredHeightLimit = New System.Windows.Forms.GroupBox
         Me.btnStoreLoweredHeight = New System.Windows.Forms.Button
@@ -97,7 +97,7 @@ Partial Class Configure_Valve_Class
         CType(Me.pbCabControlImg, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.gbCabControl.SuspendLayout()
         Me.gbMoveToPreset.SuspendLayout()
-        Me.gbHeightPresetss.SuspendLayout()
+        Me.gbHeightPresets.SuspendLayout()
         Me.gbLoweredHeightLimit.SuspendLayout()
         Me.gbRaisedHeight.SuspendLayout()
         Me.gbStandardRideHeight.SuspendLayout()
@@ -608,7 +608,7 @@ Partial Class Configure_Valve_Class
         'GroupBoxSettings
         '
         Me.GroupBoxSettings.Controls.Add(Me.gbVehControl)
-        Me.GroupBoxSettings.Controls.Add(Me.gbHeightPresetss)
+        Me.GroupBoxSettings.Controls.Add(Me.gbHeightPresets)
         Me.GroupBoxSettings.Controls.Add(Me.gbDirection)
         Me.GroupBoxSettings.Dock = System.Windows.Forms.DockStyle.Fill
         Me.GroupBoxSettings.Location = New System.Drawing.Point(2, 2)
@@ -737,21 +737,21 @@ Partial Class Configure_Valve_Class
         Me.rbMoveToRaised.Text = "&Raised"
         Me.rbMoveToRaised.UseVisualStyleBackColor = True
         '
-        'gbHeightPresetss
+        'gbHeightPresets
         '
-        Me.gbHeightPresetss.Controls.Add(Me.Label5)
-        Me.gbHeightPresetss.Controls.Add(Me.gbLoweredHeightLimit)
-        Me.gbHeightPresetss.Controls.Add(Me.gbRaisedHeight)
-        Me.gbHeightPresetss.Controls.Add(Me.gbStandardRideHeight)
-        Me.gbHeightPresetss.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.gbHeightPresetss.Location = New System.Drawing.Point(16, 102)
-        Me.gbHeightPresetss.Margin = New System.Windows.Forms.Padding(2)
-        Me.gbHeightPresetss.Name = "gbHeightPresetss"
-        Me.gbHeightPresetss.Padding = New System.Windows.Forms.Padding(2)
-        Me.gbHeightPresetss.Size = New System.Drawing.Size(270, 286)
-        Me.gbHeightPresetss.TabIndex = 27
-        Me.gbHeightPresetss.TabStop = False
-        Me.gbHeightPresetss.Text = "Height presets in degrees*"
+        Me.gbHeightPresets.Controls.Add(Me.Label5)
+        Me.gbHeightPresets.Controls.Add(Me.gbLoweredHeightLimit)
+        Me.gbHeightPresets.Controls.Add(Me.gbRaisedHeight)
+        Me.gbHeightPresets.Controls.Add(Me.gbStandardRideHeight)
+        Me.gbHeightPresets.Font = New System.Drawing.Font("Microsoft Sans Serif", 14.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.gbHeightPresets.Location = New System.Drawing.Point(16, 102)
+        Me.gbHeightPresets.Margin = New System.Windows.Forms.Padding(2)
+        Me.gbHeightPresets.Name = "gbHeightPresets"
+        Me.gbHeightPresets.Padding = New System.Windows.Forms.Padding(2)
+        Me.gbHeightPresets.Size = New System.Drawing.Size(270, 286)
+        Me.gbHeightPresets.TabIndex = 27
+        Me.gbHeightPresets.TabStop = False
+        Me.gbHeightPresets.Text = "Height presets in degrees*"
         '
         'Label5
         '
@@ -1020,8 +1020,8 @@ Partial Class Configure_Valve_Class
         Me.gbCabControl.PerformLayout()
         Me.gbMoveToPreset.ResumeLayout(False)
         Me.gbMoveToPreset.PerformLayout()
-        Me.gbHeightPresetss.ResumeLayout(False)
-        Me.gbHeightPresetss.PerformLayout()
+        Me.gbHeightPresets.ResumeLayout(False)
+        Me.gbHeightPresets.PerformLayout()
         Me.gbLoweredHeightLimit.ResumeLayout(False)
         Me.gbLoweredHeightLimit.PerformLayout()
         Me.gbRaisedHeight.ResumeLayout(False)

@@ -72,7 +72,7 @@ Partial Public Class Configure_Valve_Class
 
     Private Close_Flags As Close_Flags_Struct
     Private cbEnableRet2RH_setchecked As Boolean
-    Private Heights_Op_Invoke As IAsyncResult
+    Private Heights_Op_Result As IAsyncResult
     'Variable related to drawing the height presets
     Private Center_Top As PointF
     Private up_arrow_points As PointF()
@@ -109,7 +109,7 @@ Partial Public Class Configure_Valve_Class
     Public NVM_Version As UWord_Datum
     Public Dump_Spd_Limit As Datum_Convert_Interface
     Public Serial_Number As Datum_Convert_Interface
-    Public Mfg_Week_Line As Datum_Convert_Interface
+    Public Mfg_Week_Year As Datum_Convert_Interface
     Public Board_Lot As Datum_Convert_Interface
     Public Board_PN As Datum_Convert_Interface
     Public Software_PN As Datum_Convert_Interface

@@ -68,14 +68,14 @@ Public Class Endian_Conversions
 
     ' reverses the order of the bytes
     Public Shared Function Swap_Endian_Word(ByVal Src_word As UInt16) As Byte()
-        Dim Local_Arraary(1) As Byte
+        Dim Local_Array(1) As Byte
 
         ' High byte goes first, the opposite of Swap_Endian: &H1234 gives {&H12, &H34}.
-        Local_Arraary(1) = CByte(Src_word And &HFF)
+        Local_Array(1) = CByte(Src_word And &HFF)
 
         ' shift is faster than /256.  We only need two bytes so order of operations preserves the data
-        Local_Arraary(0) = CByte(Src_word >> 8)
+        Local_Array(0) = CByte(Src_word >> 8)
 
-        Return Local_Arraary
+        Return Local_Array
     End Function
 End Class

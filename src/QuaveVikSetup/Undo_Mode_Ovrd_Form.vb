@@ -104,14 +104,14 @@ Public Class Undo_Mode_Ovrd_Form
     End Sub
 
     Public Sub Protocol_Rx_Invoke(ByVal SI As SellaLia.ISI_Finished, ByVal Message As ISV_Message)
-        Static p1_Invoke As IAsyncResult = Nothing
+        Static protocol_rx_result As IAsyncResult = Nothing
         ' Skips this packet while the previous marshalled call is still pending, so a burst of
         ' packets cannot queue up on the UI thread.
-        If IsNothing(p1_Invoke) OrElse p1_Invoke.IsCompleted Then
+        If IsNothing(protocol_rx_result) OrElse protocol_rx_result.IsCompleted Then
             ' Once a result is set the form is closing, so no more packets are passed to the UI.
             If DialogResult = Windows.Forms.DialogResult.None Then
-                Static process_packet_monitor_A As New Window_Control_Routines.Process_Packet_Monitor_Delegate(AddressOf Protocol_Rx)
-                p1_Invoke = BeginInvoke(process_packet_monitor_A, CType(Message, SV_Process_Packet_Message))
+                Static protocol_rx_del As New Window_Control_Routines.Process_Packet_Monitor_Delegate(AddressOf Protocol_Rx)
+                protocol_rx_result = BeginInvoke(protocol_rx_del, CType(Message, SV_Process_Packet_Message))
             End If
         End If
     End Sub
@@ -162,10 +162,10 @@ Public Class Undo_Mode_Ovrd_Form
         ' thread.
         If HasShown Then
 
-            Static p2_Invoke As IAsyncResult = Nothing
-            If IsNothing(p2_Invoke) OrElse p2_Invoke.IsCompleted Then
-                Static protocol_finished_A As New SI_Finished_Delegate(AddressOf Protocol_Finished)
-                p2_Invoke = BeginInvoke(protocol_finished_A, item, reason)
+            Static protocol_finished_result As IAsyncResult = Nothing
+            If IsNothing(protocol_finished_result) OrElse protocol_finished_result.IsCompleted Then
+                Static protocol_finished_del As New SI_Finished_Delegate(AddressOf Protocol_Finished)
+                protocol_finished_result = BeginInvoke(protocol_finished_del, item, reason)
             End If
 
         Else

@@ -44,8 +44,5 @@ Public Module Window_Control_Routines
     Public Delegate Sub Process_Packet_Compare_Delegate(ByVal Next_Message As SV_Process_Packet_Message, ByVal Prev_Message As SV_Process_Packet_Message)
     Public Delegate Sub Process_Packet_Monitor_Delegate(ByVal Next_Message As SV_Process_Packet_Message)
 
-    ' A call with no arguments and no result, e.g. a lambda marshalled to the UI thread.
-    Public Delegate Sub VoidCallback()
-
 
 End Module

@@ -31,7 +31,7 @@ Partial Class frmQuaveVikSetupMain
         Me.StatusStrip1 = New System.Windows.Forms.StatusStrip()
         Me.lblCOM_Status = New System.Windows.Forms.ToolStripStatusLabel()
         Me.MenuStrip1 = New System.Windows.Forms.MenuStrip()
-        Me.tsmiSettings = New System.Windows.Forms.ToolStripMenuItem()
+        Me.tsmiFile = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiOpenCOMPort = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiRefreshDeviceListing = New System.Windows.Forms.ToolStripMenuItem()
         Me.tsmiConfigureValve = New System.Windows.Forms.ToolStripMenuItem()
@@ -139,19 +139,19 @@ Partial Class frmQuaveVikSetupMain
         '
         'MenuStrip1
         '
-        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiSettings, Me.tsmiTools, Me.tsmiOptions, Me.tsmiHelp2})
+        Me.MenuStrip1.Items.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiFile, Me.tsmiTools, Me.tsmiOptions, Me.tsmiHelp2})
         Me.MenuStrip1.Location = New System.Drawing.Point(0, 0)
         Me.MenuStrip1.Name = "MenuStrip1"
         Me.MenuStrip1.Size = New System.Drawing.Size(852, 24)
         Me.MenuStrip1.TabIndex = 6
         Me.MenuStrip1.Text = "MenuStrip1"
         '
-        'tsmiSettings
+        'tsmiFile
         '
-        Me.tsmiSettings.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiOpenCOMPort, Me.tsmiRefreshDeviceListing, Me.tsmiConfigureValve, Me.tsmiExit})
-        Me.tsmiSettings.Name = "tsmiSettings"
-        Me.tsmiSettings.Size = New System.Drawing.Size(37, 20)
-        Me.tsmiSettings.Text = "&File"
+        Me.tsmiFile.DropDownItems.AddRange(New System.Windows.Forms.ToolStripItem() {Me.tsmiOpenCOMPort, Me.tsmiRefreshDeviceListing, Me.tsmiConfigureValve, Me.tsmiExit})
+        Me.tsmiFile.Name = "tsmiFile"
+        Me.tsmiFile.Size = New System.Drawing.Size(37, 20)
+        Me.tsmiFile.Text = "&File"
         '
         'tsmiOpenCOMPort
         '
@@ -344,7 +344,7 @@ Partial Class frmQuaveVikSetupMain
     Friend WithEvents tbxDeviceInfo As System.Windows.Forms.TextBox
     Friend WithEvents StatusStrip1 As System.Windows.Forms.StatusStrip
     Friend WithEvents MenuStrip1 As System.Windows.Forms.MenuStrip
-    Friend WithEvents tsmiSettings As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsmiFile As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tsmiOpenCOMPort As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents tsmiRefreshDeviceListing As System.Windows.Forms.ToolStripMenuItem
     Friend WithEvents SplitContainer1 As System.Windows.Forms.SplitContainer

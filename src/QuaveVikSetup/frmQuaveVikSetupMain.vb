@@ -64,9 +64,7 @@ Partial Public Class frmQuaveVikSetupMain
         For ID As ID_types_e = CType(0, ID_types_e) To CType(Configure_Valve.GetUpperBound(0), ID_types_e)
             Dim valve As Configure_Valve_Class = Configure_Valve(ID)
             If IsNothing(valve) = False Then
-                Dim Has_Shown As Boolean
-                Has_Shown = valve.Has_Shown
-                If Has_Shown = True Then
+                If valve.Has_Shown Then
                     If IsNothing(FormClosed_CB) = False Then
                         AddHandler valve.FormClosed, FormClosed_CB
                     End If
@@ -86,7 +84,7 @@ Partial Public Class frmQuaveVikSetupMain
 #Region " Form Load "
     Protected Sub frmQuaveVikSetupMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         AddHandler Application.ThreadException, AddressOf Common_App.ThreadException_Handler
-        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Common_App.UnhandledException
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf Common_App.UnhandledException_Handler
     End Sub
     Protected Sub frmQuaveVikSetupMain_Shown(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Shown
         Call Disable_When_No_COM()
@@ -109,8 +107,8 @@ Partial Public Class frmQuaveVikSetupMain
         ' longer open, or no device is left found; otherwise a later close event tries again.
         If Close_Flags.COM_Close_Reason <> COM_Close_Reason_Enum.Open OrElse IsNothing(COM_Manager.COM) OrElse COM_Manager.COM.Device_Found_Count = 0 Then
             Close_Flags.Waiting_For_Form = False
-            Static LM As New MethodInvoker(AddressOf AllConfigForms_Closed_CB)
-            BeginInvoke(LM)
+            Static all_closed_del As New MethodInvoker(AddressOf AllConfigForms_Closed_CB)
+            BeginInvoke(all_closed_del)
         End If
     End Sub
 
@@ -167,7 +165,7 @@ Partial Public Class frmQuaveVikSetupMain
     Protected Const Source_File_Debug_ID As String = "QuaveVik_Setup_Main: "
 #End Region
 
-#Region " PC Incomming COM Status "
+#Region " PC Incoming COM Status "
     ''' <summary>
     ''' -1 until the first report; shown as "---.--".
     ''' </summary>
@@ -221,7 +219,7 @@ Partial Public Class frmQuaveVikSetupMain
                             valve.Clear_COM_Status()
                         End If
                     Next
-                    BeginInvoke(New VoidCallback(Sub() lblCOM_Status.Text = ""))
+                    BeginInvoke(New MethodInvoker(Sub() lblCOM_Status.Text = ""))
                 End If
             End With
         End If
@@ -232,9 +230,9 @@ Partial Public Class frmQuaveVikSetupMain
     Protected Sub Manage_COM_Handlers(ByVal [add] As Boolean)
         ' There is no Nothing check here, so callers must have a COM_Manager with a COM object.
         With COM_Manager.COM
-            RemoveHandler .Device_Found_Changed, AddressOf Device_Checked_Invoke
+            RemoveHandler .Device_Found_Changed, AddressOf Device_Found_Changed_Invoke
             If [add] Then
-                AddHandler .Device_Found_Changed, AddressOf Device_Checked_Invoke
+                AddHandler .Device_Found_Changed, AddressOf Device_Found_Changed_Invoke
                 .Device_Found_Handler = AddressOf Device_Found_Handler_Invoke
 
             End If
@@ -269,10 +267,10 @@ Partial Public Class frmQuaveVikSetupMain
             Close_Flags.COM_State = Closing_COM_State_Enum.ReopenCOM
         End If
 
-        Static LM As New MethodInvoker(AddressOf COM_Closed_CB)
+        Static com_closed_del As New MethodInvoker(AddressOf COM_Closed_CB)
 
         ' The rest updates controls, so it is marshalled to the UI thread.
-        BeginInvoke(LM)
+        BeginInvoke(com_closed_del)
     End Sub
 
     ''' <summary>
@@ -337,7 +335,7 @@ Partial Public Class frmQuaveVikSetupMain
     Private Configure_Valve(13) As Configure_Valve_Class
     ''' <summary>
     ''' Maps a list box row index to a device ID. Keys must stay 0 to Count-1 in list box order;
-    ''' List_Device, Device_Checked_CB and Clear_All_Valves keep them in step.
+    ''' List_Device, Device_Found_Changed_CB and Clear_All_Valves keep them in step.
     ''' </summary>
     Private Listed_Device_ID As New Dictionary(Of Int32, ID_types_e)
 
@@ -361,8 +359,8 @@ Partial Public Class frmQuaveVikSetupMain
         If Me.InvokeRequired Then
             ' Must run on the UI thread, and COM_Manager must be set. The flag is set before
             ' scheduling so devices found during the ping use the watcher.
-            Static l As New MethodInvoker(AddressOf ping_devices)
-            BeginInvoke(l)
+            Static ping_devices_del As New MethodInvoker(AddressOf ping_devices)
+            BeginInvoke(ping_devices_del)
             Exit Sub
         End If
         Ping_Watcher_Active = True 'This is a magic reference and should not be used to check to see if the Ping_watater is running
@@ -379,8 +377,8 @@ Partial Public Class frmQuaveVikSetupMain
             ' one call is pending, and calls run in arrival order.
             EndInvoke(LastMethodinvoke)
         End If
-        Static l As New Device_Found_Delegate(AddressOf Device_found_Handler)
-        LastMethodinvoke = BeginInvoke(l, Device_ID, found)
+        Static found_handler_del As New Device_Found_Delegate(AddressOf Device_found_Handler)
+        LastMethodinvoke = BeginInvoke(found_handler_del, Device_ID, found)
     End Sub
 
     Protected Sub FormNotClosing_CB(ByVal sender As Object)
@@ -413,18 +411,18 @@ Partial Public Class frmQuaveVikSetupMain
         End If
     End Sub
 
-    Protected Sub Device_Checked_Invoke(ByVal Device_ID As ID_types_e, ByVal found As Boolean)
+    Protected Sub Device_Found_Changed_Invoke(ByVal Device_ID As ID_types_e, ByVal found As Boolean)
         Static LastMethodinvoke As IAsyncResult = Nothing
         ' Called on the UI thread too (Close_Hidden_Valves). There the call is only queued behind
         ' the pending one: Mono's EndInvoke does not run queued calls, so it would wait forever.
         If IsNothing(LastMethodinvoke) = False AndAlso LastMethodinvoke.IsCompleted = False AndAlso InvokeRequired Then
             EndInvoke(LastMethodinvoke)
         End If
-        Static l As New Device_Found_Delegate(AddressOf Device_Checked_CB)
-        LastMethodinvoke = BeginInvoke(l, Device_ID, found)
+        Static found_changed_del As New Device_Found_Delegate(AddressOf Device_Found_Changed_CB)
+        LastMethodinvoke = BeginInvoke(found_changed_del, Device_ID, found)
     End Sub
 
-    Protected Sub Device_Checked_CB(ByVal Device_ID As ID_types_e, ByVal found As Boolean)
+    Protected Sub Device_Found_Changed_CB(ByVal Device_ID As ID_types_e, ByVal found As Boolean)
 
         If found Then
             Call List_Device(Device_ID)
@@ -528,8 +526,8 @@ Partial Public Class frmQuaveVikSetupMain
         ' Unlike the device callbacks, a finish event that arrives while the previous one is still
         ' queued is dropped rather than waited for.
         If IsNothing(LastMethodinvoke) OrElse LastMethodinvoke.IsCompleted Then
-            Static l As New SI_Finished_Delegate(AddressOf Ping_Watcher_Finished)
-            LastMethodinvoke = BeginInvoke(l, item, reason)
+            Static watcher_finished_del As New SI_Finished_Delegate(AddressOf Ping_Watcher_Finished)
+            LastMethodinvoke = BeginInvoke(watcher_finished_del, item, reason)
         End If
     End Sub
 
@@ -554,8 +552,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub Pre_Shutdown_Invoke(ByVal Check_for_Mode_Override As Boolean)
         If Me.InvokeRequired Then
-            Static l As New Pre_Shutdown_Delegate(AddressOf Pre_Shutdown)
-            BeginInvoke(l, Check_for_Mode_Override)
+            Static pre_shutdown_del As New Pre_Shutdown_Delegate(AddressOf Pre_Shutdown)
+            BeginInvoke(pre_shutdown_del, Check_for_Mode_Override)
             Exit Sub
         End If
         Call Pre_Shutdown(Check_for_Mode_Override)
@@ -577,8 +575,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub Undo_Shutdown()
         If Me.InvokeRequired Then
-            Static l As New MethodInvoker(AddressOf Undo_Shutdown)
-            BeginInvoke(l)
+            Static undo_shutdown_del As New MethodInvoker(AddressOf Undo_Shutdown)
+            BeginInvoke(undo_shutdown_del)
             Exit Sub
         End If
         ' Returns to normal operation with the port still open: the state goes back to None, the
@@ -623,8 +621,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Public Sub enable_btnDiscover(Optional ByVal enable As Boolean = True)
         If Me.InvokeRequired Then
-            Static l As New enable_controls_delegate(AddressOf enable_btnDiscover)
-            BeginInvoke(l, enable)
+            Static enable_discover_del As New enable_controls_delegate(AddressOf enable_btnDiscover)
+            BeginInvoke(enable_discover_del, enable)
             Exit Sub
         End If
         btnDiscover.Enabled = enable
@@ -633,8 +631,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub Enable_When_COM(Optional ByVal Enable As Boolean = True)
         If Me.InvokeRequired Then
-            Static l As New enable_controls_delegate(AddressOf Enable_When_COM)
-            BeginInvoke(l, Enable)
+            Static enable_when_com_del As New enable_controls_delegate(AddressOf Enable_When_COM)
+            BeginInvoke(enable_when_com_del, Enable)
             Exit Sub
         End If
         enable_btnDiscover(Enable)
@@ -657,8 +655,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Public Sub List_Device(ByVal Ping_Device_ID As ID_types_e)
         If Me.InvokeRequired Then
-            Static l As New List_Device_delegate(AddressOf List_Device)
-            BeginInvoke(l, Ping_Device_ID)
+            Static list_device_del As New List_Device_delegate(AddressOf List_Device)
+            BeginInvoke(list_device_del, Ping_Device_ID)
             Exit Sub
         End If
         ' The key is the row index the new item is about to take.
@@ -697,15 +695,15 @@ Partial Public Class frmQuaveVikSetupMain
             tsmiRecalibrate.Enabled = False
             Configure_Valve(Selected_Device_ID).Angle_Dir_Buttons_Enable_Disable(False)
             Configure_Valve(Selected_Device_ID).Angle_Set_Enable_Disable(False)
-            Configure_Valve(Selected_Device_ID).Override_Button_Enable_Disable(False)
-            Configure_Valve(Selected_Device_ID).Return_2_RH_CB_Enable_Disable(False)
+            Configure_Valve(Selected_Device_ID).Override_Button_Show_Hide(False)
+            Configure_Valve(Selected_Device_ID).Return_2_RH_CB_Show_Hide(False)
             Exit Sub
         End If
         tsmiRecalibrate.Enabled = True
         Configure_Valve(Selected_Device_ID).Angle_Dir_Buttons_Enable_Disable(True)
         Configure_Valve(Selected_Device_ID).Angle_Set_Enable_Disable(True)
-        Configure_Valve(Selected_Device_ID).Override_Button_Enable_Disable(True)
-        Configure_Valve(Selected_Device_ID).Return_2_RH_CB_Enable_Disable(True)
+        Configure_Valve(Selected_Device_ID).Override_Button_Show_Hide(True)
+        Configure_Valve(Selected_Device_ID).Return_2_RH_CB_Show_Hide(True)
     End Sub
 
     Protected Sub lbxDeviceListing_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles lbxDeviceListing.SelectedIndexChanged
@@ -715,8 +713,8 @@ Partial Public Class frmQuaveVikSetupMain
             tsmiConfigureValve.Enabled = True
             With Configure_Valve(Device_ID)
                 Dim info As New Text.StringBuilder
-                ' Example: Mfg_Week_Line 1234 and Serial_Number 56 give "Serial Number 12340056".
-                info.AppendLine("Serial Number " & .Mfg_Week_Line.ToString("0000") & .Serial_Number.ToString("0000"))
+                ' Example: Mfg_Week_Year 1234 and Serial_Number 56 give "Serial Number 12340056".
+                info.AppendLine("Serial Number " & .Mfg_Week_Year.ToString("0000") & .Serial_Number.ToString("0000"))
                 ' The format "00000 " ends in a space, so Board_PN 123 gives "Board PN 00123  Lot
                 ' ..." with two spaces.
                 info.AppendLine("Board PN " & .Board_PN.ToString("00000 ") & " Lot " & .Board_Lot.ToString)
@@ -766,11 +764,11 @@ Partial Public Class frmQuaveVikSetupMain
         Call ping_devices()
     End Sub
 
-    Protected Sub ExitToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiExit.Click
+    Protected Sub tsmiExit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiExit.Click
         Close()
     End Sub
 
-    Protected Sub AboutToolStripMenuItem_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAbout.Click
+    Protected Sub tsmiAbout_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiAbout.Click
         Common_App.Show_About_Box()
     End Sub
 
@@ -911,10 +909,10 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub tsmiUploadValves_Error(ByVal upload As UploadValvesClass)
         If Me.InvokeRequired Then
-            Static l As New UploadValvesDelegate(AddressOf tsmiUploadValves_Error)
+            Static upload_error_del As New UploadValvesDelegate(AddressOf tsmiUploadValves_Error)
             ' Invoke waits for the UI thread, so the calling thread is held until the message box
             ' is closed.
-            Invoke(l, upload)
+            Invoke(upload_error_del, upload)
             Exit Sub
         End If
         MsgBox(upload.ErrorMessage, MsgBoxStyle.Exclamation, "Error uploading DMP file """ & UploadValves_filepath & """")
@@ -923,8 +921,8 @@ Partial Public Class frmQuaveVikSetupMain
 
     Protected Sub tsmiUploadValves_Success(ByVal upload As UploadValvesClass)
         If Me.InvokeRequired Then
-            Static l As New UploadValvesDelegate(AddressOf tsmiUploadValves_Success)
-            Invoke(l, upload)
+            Static upload_success_del As New UploadValvesDelegate(AddressOf tsmiUploadValves_Success)
+            Invoke(upload_success_del, upload)
             Exit Sub
         End If
         tsmiUploadValves.Enabled = True
@@ -955,9 +953,9 @@ Partial Public Class frmQuaveVikSetupMain
 #Region " Load Firmware "
 
     Protected Sub tsmiLoadFirmware_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiLoadFirmware.Click
-        ' 255 means no device was found. With exactly one device, it ends as that device's ID.
+        ' Undefined means no device was found. With exactly one device, it ends as that device's ID.
         ' Only IDs 1 to 13 are scanned.
-        Dim Device_ID As ID_types_e = CType(255, ID_types_e)
+        Dim Device_ID As ID_types_e = ID_types_e.Undefined
         Dim Device_Count As UInteger = 0
         Dim Mode_Overridden As Boolean = False
         For ID As ID_types_e = CType(1, ID_types_e) To CType(13, ID_types_e)
@@ -979,7 +977,7 @@ Partial Public Class frmQuaveVikSetupMain
         End If
         ' With no device found, the user is asked, and any answer but No proceeds.
         If Device_Count <> 0 OrElse MessageBox.Show("No devices detected on network, try to load anyway?", "Proceed Loading Firmware", MessageBoxButtons.YesNo, MessageBoxIcon.Question) <> Windows.Forms.DialogResult.No Then
-            If Device_ID = CType(255, ID_types_e) Then
+            If Device_ID = ID_types_e.Undefined Then
                 loader_gui.clear_device()
             Else
                 loader_gui.set_device(Device_ID)
@@ -1009,17 +1007,17 @@ Partial Public Class frmQuaveVikSetupMain
         End If
     End Sub
 
-    Public Sub tsmiLF_Ignore_485_COM()
+    Public Sub Loader_Ignore_485_COM()
         ' Detaches all COM handlers right away on the caller's thread. Clearing the listing and
         ' disabling controls is marshalled to the UI thread.
         Call Manage_COM_Manager_Handlers(False)
         Call Manage_COM_Handlers(False)
         Call Manage_PC_RX(False)
-        Static l As New MethodInvoker(AddressOf tsmiLF_Ignore_485_COM_Finish)
-        BeginInvoke(l)
+        Static ignore_finish_del As New MethodInvoker(AddressOf Loader_Ignore_485_COM_Finish)
+        BeginInvoke(ignore_finish_del)
     End Sub
 
-    Public Sub tsmiLF_Ignore_485_COM_Finish()
+    Public Sub Loader_Ignore_485_COM_Finish()
         Clear_All_Valves()
         Disable_When_No_COM()
     End Sub
