@@ -187,7 +187,9 @@ Public Class ValveWindowTests
         Next
 
         ' the valve falls silent (rebooting) while the undo dialog is open: the dialog shows why until its Ok is clicked
+        ' polling stops while the window is hidden: only once it is shown again do the state and its radio button return to Normal
         Valve.Show()
+        Pump_Until(Function() Not Valve.Is_Mode_Override_Set() AndAlso Find(Of RadioButton)(Valve, "rbCabControlNormal").Checked)
         Find(Of RadioButton)(Valve, "rbCabControlOverride").Checked = True
         Pump_Until(Function() Valve.Is_RS485_Mode_Ovrd_Set() AndAlso Find(Of GroupBox)(Valve, "gbMoveToPreset").Enabled)
         Find(Of RadioButton)(Valve, "rbMoveToRaised").Checked = True
